@@ -292,7 +292,7 @@ Partial Public Class Form1
             coord_rect_S = New RectangleF(12 * is_PDA_VGA + 1, Map_Base.Size.Height - 22 * is_PDA_VGA - 1, 65 * is_PDA_VGA, 10 * is_PDA_VGA)
             smallitefont = New Font(FontFamily.GenericSansSerif, 7, FontStyle.Regular)
             labelfont = New Font(FontFamily.GenericSansSerif, 7, FontStyle.Regular)
-            labelfont_condensed = New Font(FontFamily.GenericSansSerif, 7 / is_PDA_VGA, FontStyle.Regular)
+            labelfont_condensed = New Font(FontFamily.GenericSansSerif, CSng(7 / is_PDA_VGA), FontStyle.Regular)
             waypointfont_bold = New Font(FontFamily.GenericSansSerif, 7, FontStyle.Bold)
             myblackfontbrush = New SolidBrush(Color.Black)
             mygrayfontbrush = New SolidBrush(Color.Black)
@@ -685,12 +685,12 @@ Partial Public Class Form1
             If is_map_perspective = 0 And Not (GPS_Centered = 1 And Show_direction = 0 And Not (GPS_Fix = Language(89)) And GPS_Active = True) Then
                 ' Four white lines offset by one pixel around the black cross give it a light
                 ' outline on dark maps. Each arm is 5 × is_PDA_VGA long.
-                g.DrawLine(myinpen, Map_Base.Size.Width / 2 + 1 - 5 * is_PDA_VGA, Map_Base.Size.Height / 2 - 1, Map_Base.Size.Width / 2 + 5 * is_PDA_VGA - 1, Map_Base.Size.Height / 2 - 1)
-                g.DrawLine(myinpen, Map_Base.Size.Width / 2 + 1 - 5 * is_PDA_VGA, Map_Base.Size.Height / 2 + 1, Map_Base.Size.Width / 2 + 5 * is_PDA_VGA - 1, Map_Base.Size.Height / 2 + 1)
-                g.DrawLine(myinpen, Map_Base.Size.Width / 2 - 1, Map_Base.Size.Height / 2 - 5 * is_PDA_VGA + 1, Map_Base.Size.Width / 2 - 1, Map_Base.Size.Height / 2 + 5 * is_PDA_VGA - 1)
-                g.DrawLine(myinpen, Map_Base.Size.Width / 2 + 1, Map_Base.Size.Height / 2 - 5 * is_PDA_VGA + 1, Map_Base.Size.Width / 2 + 1, Map_Base.Size.Height / 2 + 5 * is_PDA_VGA - 1)
-                g.DrawLine(myoutpen, Map_Base.Size.Width / 2 - 5 * is_PDA_VGA, Map_Base.Size.Height / 2, Map_Base.Size.Width / 2 + 5 * is_PDA_VGA, Map_Base.Size.Height / 2)
-                g.DrawLine(myoutpen, Map_Base.Size.Width / 2, Map_Base.Size.Height / 2 - 5 * is_PDA_VGA, Map_Base.Size.Width / 2, Map_Base.Size.Height / 2 + 5 * is_PDA_VGA)
+                g.DrawLine(myinpen, CSng(Map_Base.Size.Width / 2 + 1 - 5 * is_PDA_VGA), CSng(Map_Base.Size.Height / 2 - 1), CSng(Map_Base.Size.Width / 2 + 5 * is_PDA_VGA - 1), CSng(Map_Base.Size.Height / 2 - 1))
+                g.DrawLine(myinpen, CSng(Map_Base.Size.Width / 2 + 1 - 5 * is_PDA_VGA), CSng(Map_Base.Size.Height / 2 + 1), CSng(Map_Base.Size.Width / 2 + 5 * is_PDA_VGA - 1), CSng(Map_Base.Size.Height / 2 + 1))
+                g.DrawLine(myinpen, CSng(Map_Base.Size.Width / 2 - 1), CSng(Map_Base.Size.Height / 2 - 5 * is_PDA_VGA + 1), CSng(Map_Base.Size.Width / 2 - 1), CSng(Map_Base.Size.Height / 2 + 5 * is_PDA_VGA - 1))
+                g.DrawLine(myinpen, CSng(Map_Base.Size.Width / 2 + 1), CSng(Map_Base.Size.Height / 2 - 5 * is_PDA_VGA + 1), CSng(Map_Base.Size.Width / 2 + 1), CSng(Map_Base.Size.Height / 2 + 5 * is_PDA_VGA - 1))
+                g.DrawLine(myoutpen, CSng(Map_Base.Size.Width / 2 - 5 * is_PDA_VGA), CSng(Map_Base.Size.Height / 2), CSng(Map_Base.Size.Width / 2 + 5 * is_PDA_VGA), CSng(Map_Base.Size.Height / 2))
+                g.DrawLine(myoutpen, CSng(Map_Base.Size.Width / 2), CSng(Map_Base.Size.Height / 2 - 5 * is_PDA_VGA), CSng(Map_Base.Size.Width / 2), CSng(Map_Base.Size.Height / 2 + 5 * is_PDA_VGA))
             End If
 
             ' WIN_waypoints
@@ -1243,17 +1243,17 @@ Partial Public Class Form1
                     If M = 0 Then
                         ' The north spoke is drawn nine times at one-pixel offsets to make it
                         ' thicker.
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
-                        g.DrawLine(New Pen(Color.Red), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 + 1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 - 1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
+                        g.DrawLine(New Pen(Color.Red), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1 + 1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
                     Else
-                        g.DrawLine(New Pen(Color.Black), Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA, Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1, GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA)
+                        g.DrawLine(New Pen(Color.Black), CSng(Math.Sin(back_angle_radian) * 5 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 5 * is_PDA_VGA), CSng(Math.Sin(back_angle_radian) * 10 * is_PDA_VGA + GPS_indicator_X1), CSng(GPS_indicator_Y1 - Math.Cos(back_angle_radian) * 10 * is_PDA_VGA))
                     End If
                 Next
                 g.DrawEllipse(myoutpen, GPS_indicator_X1 - 11 * is_PDA_VGA, GPS_indicator_Y1 - 11 * is_PDA_VGA, 22 * is_PDA_VGA, 22 * is_PDA_VGA)

@@ -7,7 +7,6 @@ Imports System.Windows.Forms
 Imports System.Drawing
 Imports Microsoft.VisualBasic.ControlChars
 Imports System.IO.IsolatedStorage
-Imports System.Text.Encoding
 Imports System.BitConverter
 Imports System.Media
 

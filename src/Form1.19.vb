@@ -65,7 +65,7 @@ Partial Public Class Form1
                 ' latT, cos latP·sin latT − sin latP·cos latT·cos Δlon), with Δlon = target −
                 ' position (the −1 flips Pos − Target). The result is in −180..180 degrees.
                 ' Example: position 0,0 and target 0,1 gives atan2(sin 1°, 0) = 90.
-                Target_Dir = CShort(Math.Round((Atan2((-1 * Sin(ToRadians(Pos_Lon_Valid - Target_Lon)) * Cos(ToRadians(Target_Lat))), (Cos(ToRadians(Pos_Lat_Valid)) * Sin(ToRadians(Target_Lat)) - Sin(ToRadians(Pos_Lat_Valid)) * Cos(ToRadians(Target_Lat)) * Cos(ToRadians(Pos_Lon_Valid - Target_Lon)))) * 180 / PI, 0)))
+                Target_Dir = CShort(Math.Round(Atan2((-1 * Sin(ToRadians(Pos_Lon_Valid - Target_Lon)) * Cos(ToRadians(Target_Lat))), (Cos(ToRadians(Pos_Lat_Valid)) * Sin(ToRadians(Target_Lat)) - Sin(ToRadians(Pos_Lat_Valid)) * Cos(ToRadians(Target_Lat)) * Cos(ToRadians(Pos_Lon_Valid - Target_Lon)))) * 180 / PI, 0))
 
 
                 ' Maps −180..−1 onto 180..359, so −90 becomes 270. An exact −180 becomes 180.

@@ -25,6 +25,10 @@ Partial Public Class Form1
         Dim PresetID, PresetID8 As String
         Dim nBytesReturned As Integer
         Dim OutBuffer(19) As Byte
+        METHOD_BUFFERED = 0
+        FILE_ANY_ACCESS = 0
+        FILE_DEVICE_HAL = &H101
+        IOCTL_HAL_GET_DEVICEID = (FILE_DEVICE_HAL << 16) Or (FILE_ANY_ACCESS << 14) Or (21 << 2) Or METHOD_BUFFERED
         bFinished = False
         cbOutBuffer = OutBuffer.Length
         ' The first four bytes tell the call how large the buffer is.
