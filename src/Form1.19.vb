@@ -16,7 +16,7 @@ Partial Public Class Form1
         If Not bitmap_offscreen_target Is Nothing Then
             bitmap_offscreen_target.Dispose()
         End If
-        bitmap_offscreen_target = New Bitmap(Compass_big.Image)
+        bitmap_offscreen_target = New Bitmap(Bitmap_original_target_big)
         Dim g As Graphics = System.Drawing.Graphics.FromImage(bitmap_offscreen_target)
         Dim l_font1 As New System.Drawing.Font(FontFamily.GenericSansSerif, CSng(14), FontStyle.Bold)
         Dim l_font2 As New System.Drawing.Font(FontFamily.GenericSansSerif, CSng(14), FontStyle.Regular)
