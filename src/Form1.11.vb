@@ -51,7 +51,7 @@ Partial Public Class Form1
 
 #End Region
 
-    Private Sub Map_UP_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Map_UP_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Map_UP.Click
         Dim tmplat, tmplon As Double
 
         ' The geographic point at the centre of the current view must be read before
@@ -92,7 +92,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Map_DOWN_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Map_DOWN_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Map_Down.Click
         Dim tmplat, tmplon As Double
 
         tmplat = Map_lat_ref - ((Map_Base.Size.Height / 2) - cy) / Pix_y_2_Lat
@@ -125,7 +125,7 @@ Partial Public Class Form1
         Display_Map()
 
     End Sub
-    Private Sub MenuItem75_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem75_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem75.Click
 
         ' Shifts the pan offset so the tapped pixel lands at the view centre; with a width of 240
         ' and Tap_x = 150, cx decreases by 30.
@@ -135,7 +135,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub MenuItem73_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem73_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem73.Click
 
         ' Converts the tap from screen pixels to map-image pixels by removing the pan offset and
         ' the zoom; Tap_x = 100, cx = -50, Map_scale = 2 gives 75. The result is rounded to
@@ -305,7 +305,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub MenuItem74_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem74_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem74.Click
 
         CSet2_x = (Tap_x - cx) / Map_scale
         CSet2_y = (Tap_y - cy) / Map_scale
@@ -452,7 +452,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem71_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem71_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem71.Click
 
         ' Way_Label is set outside the Try, so it changes even if formatting the target fails;
         ' isTarget is also already True by the time the format call runs.
@@ -479,7 +479,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub MenuItem54_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem54_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem54.Click
 
         ' Any value other than 1 switches direction display on; the map is redrawn only when it is
         ' visible.
@@ -495,7 +495,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem56_Click_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem56_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem56.Click
         ' Any value other than 1 switches averaging on; nothing is redrawn here.
         If Averaging = 1 Then
             Averaging = 0
@@ -507,7 +507,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub MenuItem65_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem65_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem65.Click
 
         'Tunning alternative Target (WayPoint)
         Get_pos_in_progress = False

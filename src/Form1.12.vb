@@ -36,7 +36,7 @@ Partial Public Class Form1
     Friend WithEvents ProgressBar2 As System.Windows.Forms.ProgressBar
 #End Region
 
-    Private Sub OK_Add_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OK_Add_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Add.Click
         'Same button used for coorrectly entered data when adding or modifying point(s) but different actions are required.
         Dim M_Name As String
         Dim m_Type As String
@@ -268,7 +268,7 @@ Partial Public Class Form1
     End Sub
 
     '***************************EVENTS**************************
-    Private Sub MenuItem77_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem77_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem77.Click
         ' Only 0 and 1 are used. The map is redrawn only when it is on screen.
         If Show_track = 1 Then
             Show_track = 0
@@ -279,7 +279,7 @@ Partial Public Class Form1
         End If
         If Map_Base.Visible = True Then Display_Map()
     End Sub
-    Private Sub MenuItem78_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem78_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem78.Click
         Dim converted_lines() As String
         Dim cont_inoutstr As String
         Dim readpos_fromtst As StreamReader
@@ -367,7 +367,7 @@ Partial Public Class Form1
             End If
         End If
     End Sub
-    Private Sub Track_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Track_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Track_OK.Click
         Hide_All(True)
     End Sub
     Private Sub Del_butt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -429,7 +429,7 @@ Partial Public Class Form1
     End Sub
     'Event to set track interval
 
-    Private Sub MenuItem80_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem80_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem80.Click
         track_int_menu_clear()
         MenuItem80.Checked = True
         ' The Tr_interval code is an index, not a time. Codes 1-7 map to 1 s, 2 s, 5 s, 10 s, 30
@@ -437,13 +437,13 @@ Partial Public Class Form1
         Timer2.Interval = 1000 '1 Sec
         Tr_interval = 1
     End Sub
-    Private Sub MenuItem81_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem81_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem81.Click
         track_int_menu_clear()
         MenuItem81.Checked = True
         Timer2.Interval = 2000 '2 Sec
         Tr_interval = 2
     End Sub
-    Private Sub MenuItem82_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem82_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem82.Click
         track_int_menu_clear()
         MenuItem82.Checked = True
         Timer2.Interval = 5000 '5 Sec
@@ -452,25 +452,25 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub MenuItem87_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem87_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem87.Click
         track_int_menu_clear()
         MenuItem87.Checked = True '10 Sec
         Timer2.Interval = 10000
         Tr_interval = 4
     End Sub
-    Private Sub MenuItem88_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem88_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem88.Click
         track_int_menu_clear()
         MenuItem88.Checked = True '30 Sec
         Timer2.Interval = 30000
         Tr_interval = 5
     End Sub
-    Private Sub MenuItem89_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem89_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem89.Click
         track_int_menu_clear()
         MenuItem89.Checked = True '1 Min
         Timer2.Interval = 60000
         Tr_interval = 6
     End Sub
-    Private Sub MenuItem90_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem90_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem90.Click
         track_int_menu_clear()
         MenuItem90.Checked = True '5 Min
         Timer2.Interval = 300000

@@ -21,7 +21,7 @@ Partial Public Class Form1
 
         Public tracklog_on As Byte
 
-        Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
             ' Nothing is recorded without valid data and a fix string other than Language(89).
             If GPS_Active = True AndAlso (GPS_Valid_Data > 0 And GPS_Fix <> Language(89)) Then
                 ' Slots run from 1 to t_max and slot 0 is never used; t_max = 0 means no track

@@ -16,7 +16,7 @@ Partial Public Class Form1
 
 
 
-    Private Sub Main_menu_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Main_menu_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Main_menu.MouseDown
         ' Each menu hot zone is in base layout units multiplied by is_PDA_VGA. The zones are
         ' tested with separate If blocks, not ElseIf, and all bounds are exclusive, so a tap
         ' exactly on an edge hits no zone.
@@ -395,7 +395,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub OK_Getpos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OK_Getpos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Getpos.Click
         ' Clearing GPS_Active makes the next capture or navigation call GPS_StartRead again.
         GPS_Active = False
         Me.Hide_All(False)
@@ -456,7 +456,7 @@ Partial Public Class Form1
     ''' This repeats the capture start of the first Main_menu_MouseDown zone, so the two must be
     ''' kept in step.
     ''' </summary>
-    Private Sub MenuItem95_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem95_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem95.Click
 
         Number_of_data = 0
         Pos_Lat_Valid = 0
@@ -477,7 +477,7 @@ Partial Public Class Form1
         Timer1.Enabled = True
     End Sub
 
-    Private Sub MenuItem70_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem70_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem70.Click
 
         Hide_All(False)
         Panel1.Visible = True

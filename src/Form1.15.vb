@@ -9,7 +9,7 @@ Imports System.Drawing.Imaging
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub Map_Base_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Map_Base_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Map_Base.MouseMove
         Dim device As Graphics
         Dim cur_x, cur_y As Double
         Dim xi, yi As Integer
@@ -165,7 +165,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Map_Base_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Map_Base_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Map_Base.MouseUp
         Dim xx_s As Integer
         Dim thick_pen As Pen
         Dim fnt As Font
@@ -274,7 +274,7 @@ Partial Public Class Form1
         ' Cleared on every release, so MouseMove panning stays off until fine scroll is set again.
         finescroll_map = False
     End Sub
-    Private Sub MenuItem98_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem98_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem98.Click
         Map_tap_mode = 2
     End Sub
     Private Sub Modify_butt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

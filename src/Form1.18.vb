@@ -326,7 +326,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub ComboBox2_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox2_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox2.SelectedIndexChanged
 
         active_wp_type = ComboBox2.SelectedIndex
         ' Every type change starts again from the first subtype.

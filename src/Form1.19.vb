@@ -253,7 +253,7 @@ Partial Public Class Form1
 #End Region
 
 #Region "Listview manipulation"
-    Private Sub ListView1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ListView1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView1.SelectedIndexChanged
         Dim SelectedIndexCollection As ListView.SelectedIndexCollection = ListView1.SelectedIndices
         Dim i As Integer = -1
         Dim name As String

@@ -409,7 +409,7 @@ Partial Public Class Form1
     ''' the zoom-in, so only a short press zooms in. The timer and flag are reset on every release,
     ''' so each press starts fresh.
     ''' </summary>
-    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         If e.KeyCode = Keys.Enter And Map_Base.Visible And was_key_zoom_out = False Then
             Timer9.Enabled = False
             was_key_zoom_out = False

@@ -3,7 +3,7 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sr As StreamReader
         Dim i As Integer
 

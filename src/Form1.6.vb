@@ -104,7 +104,7 @@ Partial Public Class Form1
 
 #Region "Locate"
 
-    Private Sub Save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Save.Click
         Dim old_view As Boolean
         ' First click shows the averaged position and the entry fields; the next click, with
         ' saveGetPos cleared, stores the waypoint.
@@ -193,7 +193,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Cancel_Save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Cancel_Save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Save.Click
         If saveGetPos Then
             saveGetPos = False
         End If
@@ -217,7 +217,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem30_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem30_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem30.Click
         ' Zero the count and averages so the next averaging run starts empty; Save is hidden until
         ' enough new samples arrive.
         Number_of_data = 0
@@ -234,7 +234,7 @@ Partial Public Class Form1
 #End Region
 
 
-    Private Sub MenuItem67_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem67_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem67.Click
 
         Get_pos_in_progress = False
         Hide_All(False)
@@ -283,7 +283,7 @@ Partial Public Class Form1
         Cancel_View.Visible = True
     End Sub
 
-    Private Sub Cancel_View_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Cancel_View_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_View.Click
         If saveGetPos Then
             Hide_All(False)
             Stop_butt.Visible = False : Start_butt.Visible = False
@@ -299,7 +299,7 @@ Partial Public Class Form1
 
 #Region "Locate"
 
-    Private Sub MenuItem31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem31.Click
         Get_pos_in_progress = False
         Hide_All(False)
         Panel1.Visible = True : Grey_panel_pic.Visible = True
@@ -325,7 +325,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub OK_View_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OK_View_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_View.Click
         Dim item As Integer
         Dim itemCol As ListView.SelectedIndexCollection = Me.ListView1.SelectedIndices
         Dim lat, lon, alt, speed As Double
@@ -495,7 +495,7 @@ Partial Public Class Form1
 #End Region
 
 
-    Private Sub MenuItem33_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem33_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem33.Click
 
         ' Convert only when leaving a feet unit, so a repeated click does not divide twice; e.g.
         ' 328.08 ft becomes 100 m.
@@ -526,7 +526,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem34_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem34_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem34.Click
         ' Every non-zero Unit already uses feet, so only a switch from metres converts; e.g. 100 m
         ' becomes 328.08 ft.
         If Unit = 0 Then

@@ -90,7 +90,7 @@ Partial Public Class Form1
     Public Map_target_id As Integer
 
 
-    Private Sub OK_Target_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OK_Target_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Target.Click
         Dim Lat_2_f, Lon_2_f As Double
         Dim Lat_minus_sign As Boolean = False
         Dim Lon_minus_sign As Boolean = False
@@ -347,7 +347,7 @@ Partial Public Class Form1
     ''' Cancel returns to the map view when the entry panel was opened from the map, otherwise to
     ''' the main screen. Any point modification is abandoned.
     ''' </summary>
-    Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel.Click
         If Map_invoke = True Then
             Hide_All(False)
             Map_set_mode = 0
@@ -369,7 +369,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Opens the coordinate entry panel with all boxes reset to "0" and the waypoint list set up.
     ''' </summary>
-    Private Sub MenuItem36_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem36_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem36.Click
         Way_Label = ""
         Menu_invoke = False
         Get_pos_in_progress = False
@@ -488,7 +488,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' The compass view opens only once a target has been confirmed. Otherwise a warning is shown.
     ''' </summary>
-    Private Sub MenuItem37_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem37_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem37.Click
         If isTarget = True Then
             Get_pos_in_progress = False
             Hide_All(False)
@@ -539,7 +539,7 @@ Partial Public Class Form1
     ''' The port is stopped first because the baud rate in BRate is only applied when GPS_StartRead
     ''' enables the port.
     ''' </summary>
-    Private Sub MenuItem40_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem40_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem40.Click
 
         'if getting position in progress or pos view then reload
         GPS_StopRead()
@@ -591,7 +591,7 @@ Partial Public Class Form1
         GPS_Active = False
     End Sub
 
-    Private Sub MenuItem42_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem42_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem42.Click
 
         If About_screen.Visible = False Then
             Get_pos_in_progress = False
@@ -604,21 +604,21 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub About_screen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub About_screen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles About_screen.Click
         Hide_All(True)
     End Sub
 
     ''' <summary>
     ''' Sonar_Sound 0 and 1 are the two sound choices. The two menu items act as a single choice.
     ''' </summary>
-    Private Sub MenuItem44_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem44_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem44.Click
         MenuItem44.Checked = True
         MenuItem45.Checked = False
         Sonar_Sound = 0
 
     End Sub
 
-    Private Sub MenuItem45_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem45_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem45.Click
         MenuItem44.Checked = False
         MenuItem45.Checked = True
         Sonar_Sound = 1
@@ -628,7 +628,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Datum_f 0 selects the full format. Refresh_date redraws the shown values in it.
     ''' </summary>
-    Private Sub MenuItem48_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem48_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem48.Click
         MenuItem48.Checked = True
         MenuItem49.Checked = False
         MenuItem68.Checked = False
@@ -639,7 +639,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Datum_f 1 selects the short format.
     ''' </summary>
-    Private Sub MenuItem49_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem49_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem49.Click
         MenuItem48.Checked = False
         MenuItem68.Checked = False
         MenuItem49.Checked = True
@@ -647,7 +647,7 @@ Partial Public Class Form1
         Refresh_date()
     End Sub
 
-    Private Sub MenuItem46_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem46_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem46.Click
         Dim dir_app As String
         dir_app = GetAppPath()
         ' The help page is expected next to the application.
@@ -660,7 +660,7 @@ Partial Public Class Form1
     ''' Loads a cache file chosen by its extension. Files ending in neither "loc" nor "gpx" parse no
     ''' caches.
     ''' </summary>
-    Private Sub MenuItem52_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem52_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem52.Click
 
         Dim temp_vs_list As Boolean
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -699,7 +699,7 @@ Partial Public Class Form1
     ''' Back first leaves the big compass, then returns to the map if it was the caller, otherwise
     ''' reopens the point list.
     ''' </summary>
-    Private Sub Pos_view_back_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Pos_view_back_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Pos_view_back.Click
         If Compass_big.Visible = True Then
             Panel3.Visible = True
             Panel1.Visible = False
@@ -737,7 +737,7 @@ Partial Public Class Form1
     ''' Fix data is reset only when leaving the map, so a later view does not start from the old
     ''' position.
     ''' </summary>
-    Private Sub Map_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Map_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Map_Ok.Click
         If Map_Base.Visible = True Then
 
             'reset waypoint data 

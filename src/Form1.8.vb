@@ -82,7 +82,7 @@ Partial Public Class Form1
     Friend WithEvents MenuItem97 As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem111 As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem112 As System.Windows.Forms.MenuItem
-    Private Sub MenuItem25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem25.Click
         Dim stato_lettura As Integer = 0
         map_from_GTM = 0
         If OpenFileDialog2.ShowDialog() = DialogResult.OK Then
@@ -198,12 +198,12 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem61_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem61_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem61.Click
         Hide_All(True)
         ShowMyMap()
     End Sub
 
-    Private Sub Map_Base_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Map_Base_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Map_Base.MouseDown
         down_move_center = True
         Map_invoke = True
         Tap_x = e.X
@@ -602,7 +602,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem64_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem64_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem64.Click
         Map_scale = 1.0
         ' Only cx is reset, since ShowMyMap decides on cx alone and then recomputes both.
         cx = -15000

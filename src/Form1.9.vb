@@ -117,7 +117,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub MenuItem59_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem59_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem59.Click
         If GPS_Centered = 1 Then
             GPS_Centered = 0
             MenuItem59.Checked = False
@@ -135,7 +135,7 @@ Partial Public Class Form1
 
   
    
-    Private Sub MenuItem63_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem63_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem63.Click
 
         If Map_waypoints = 1 Then
             Map_waypoints = 0

@@ -6,7 +6,7 @@ Imports System.Net
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub MenuItem97_Click(ByVal sender As Object, ByVal e As System.EventArgs) 'Locate
+    Private Sub MenuItem97_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem97.Click 'Locate
         Hide_All(False)
         Panel1.Visible = True
         Grey_panel_pic.Visible = True
@@ -36,7 +36,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub MenuItem99_Click(ByVal sender As Object, ByVal e As System.EventArgs) 'GPS
+    Private Sub MenuItem99_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem99.Click 'GPS
         ' Switching to GPS resets the measured distance.
         Dist_pix = 0
         Dist_track_lon = 0
@@ -45,7 +45,7 @@ Partial Public Class Form1
         Display_Map()
     End Sub
 
-    Private Sub Reg_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Reg_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Reg_OK.Click
         ' Substring(0, 9) throws if the device ID is shorter than nine characters.
         Dim PDA_ID As String = GetDeviceID.Substring(0, 9)
         Dim FilePath As String
@@ -129,7 +129,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If Map_Base.Visible Then
             If Map_calibrated Then
                 Dim Actual_lat, Actual_lon As Double
@@ -197,7 +197,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub MenuItem101_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem101_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem101.Click
         ' Track_AS toggles between 0 and 1, and the check mark mirrors it.
         If Track_AS = 1 Then
             Track_AS = 0
@@ -208,7 +208,7 @@ Partial Public Class Form1
         End If
     End Sub
     
-    Private Sub Map_Zoom_in_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Map_Zoom_in_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Map_Zoom_in.Click
         Dim Actual_scale_mode_query_zoomin As Boolean = False
         ' And binds tighter than Or, so this has two cases. A real map zooms while its doubled
         ' bitmap stays under 64,000,000 pixels (2000x1500 at scale 1 becomes 4000x3000 =
