@@ -456,7 +456,7 @@ Partial Public Class Form1
     ''' a degree keeps at least 2 pixels. When zoomed out below 1, a coarser map covering the view
     ''' centre may be switched to.
     ''' </summary>
-    Private Sub Map_Zoom_out_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Map_Zoom_out_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Map_Zoom_out.Click
         Dim Actual_scale_mode_query_zoomout As Boolean = False
         If Blank_map = 0 And Map_scale > 0.125 Or Blank_map = 1 And Pix_x_2_Lon >= 2 Then
             Map_scale /= 2
