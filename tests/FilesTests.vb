@@ -7,18 +7,6 @@ Imports System.Reflection
 ''' </summary>
 Public Class FilesTests
 
-    Private Shared Function Field(ByVal form As Form1, ByVal name As String) As FieldInfo
-        Return GetType(Form1).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
-    End Function
-
-    Private Shared Sub CallPrivate(ByVal form As Form1, ByVal name As String, ByVal ParamArray args() As Object)
-        GetType(Form1).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, args)
-    End Sub
-
-    Private Shared Function TempFile(ByVal extension As String) As String
-        Return Path.Combine(Path.GetTempPath(), "brabenex_" & Guid.NewGuid().ToString("N") & extension)
-    End Function
-
     <Fact>
     Public Sub Marks_written_as_GPX_come_back_whole_through_the_waypoint_reader()
         Dim file As String = TempFile(".gpx")
@@ -29,15 +17,15 @@ Public Class FilesTests
         marks(2).name = "Home" : marks(2).desc = "second" : marks(2).type = ""
         Using form As New Form1()
             Form1.Decimal_digit = (1.1).ToString().Substring(1, 1)
-            Field(form, "M_positions").SetValue(form, marks)
+            SetField(form, "M_positions", marks)
             form.m_max = 2
             form.Write_wp_to_gpx(file, 1)
 
             form.Geocaching_fname = file
             form.G_dim_max = 2
-            Field(form, "G_positions").SetValue(form, New Position_data(2) {})
-            CallPrivate(form, "Parse_GC_waypoints_from_gpx", New ProgressBar())
-            Dim read() As Position_data = Field(form, "G_positions").GetValue(form)
+            SetField(form, "G_positions", New Position_data(2) {})
+            Invoke(form, "Parse_GC_waypoints_from_gpx", New ProgressBar())
+            Dim read() As Position_data = Field(form, "G_positions")
 
             Assert.Equal(2, form.g_max)
             Assert.Equal(47.123456, read(1).lat, 6)
@@ -69,12 +57,12 @@ Public Class FilesTests
         Next
         Using form As New Form1()
             Form1.Decimal_digit = (1.1).ToString().Substring(1, 1)
-            Field(form, "G_positions").SetValue(form, old)
+            SetField(form, "G_positions", old)
             form.G_dim_max = 4
             form.g_max = 3
             form.Geocaching_fname = file
-            CallPrivate(form, "Parse_GC_waypoints_from_loc", New ProgressBar())
-            Dim read() As Position_data = Field(form, "G_positions").GetValue(form)
+            Invoke(form, "Parse_GC_waypoints_from_loc", New ProgressBar())
+            Dim read() As Position_data = Field(form, "G_positions")
 
             Assert.Equal(2, form.g_max)
             Assert.Equal("GC1A2B3", read(1).name)
@@ -100,7 +88,7 @@ Public Class FilesTests
             form.ListView1 = New ListView()
             form.is_PDA_VGA = 1 : form.l_height = 152 : form.l_top = 47
             form.Icon_type = New String() {"Waypoint", "Geocache", "Home"}
-            Field(form, "M_positions").SetValue(form, marks)
+            SetField(form, "M_positions", marks)
             form.m_max = 3
             ' Subtype 3 is the third icon type, "Home".
             form.active_wp_type = 0 : form.active_wp_subtype = 3
@@ -112,14 +100,14 @@ Public Class FilesTests
             Assert.Equal(152, form.ListView1.Height)
 
             ' Moving the last route point up goes through the menu handler, which reads column 0.
-            Field(form, "R_positions").SetValue(form, route)
+            SetField(form, "R_positions", route)
             form.r_max = 3
             form.active_wp_type = 4 : form.active_wp_subtype = 0
             form.ListView1_upload()
             form.ListView1.Items(2).Selected = True
             form.MenuItem178 = New MenuItem()
             form.MenuItem178.PerformClick()
-            Dim moved() As Route_data = Field(form, "R_positions").GetValue(form)
+            Dim moved() As Route_data = Field(form, "R_positions")
             Assert.Equal("ACB", moved(1).name & moved(2).name & moved(3).name)
             Assert.Equal("C", form.ListView1.Items(1).SubItems(1).Text)
         End Using

@@ -6,32 +6,6 @@ Imports System.Threading
 ''' <summary>Rules of issue 3's members, checked through the first-commit code that relies on them.</summary>
 Public Class MathTests
 
-    Private Shared Sub Run(ByVal form As Form1, ByVal name As String, ByVal ParamArray args() As Object)
-        GetType(Form1).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, args)
-    End Sub
-
-    ''' <summary>Runs action, closing every MsgBox it shows; returns "prompt|title;" for each.</summary>
-    Private Shared Function MsgBoxes(ByVal action As Action) As String
-        Dim shown As String = ""
-        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-                                   If f.Modal Then
-                                       ' Mono's message box keeps its prompt in msgbox_text.
-                                       shown &= f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f) & "|" & f.Text & ";"
-                                       f.Close()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Dispose()
-        End Try
-        Return shown
-    End Function
-
     <Fact>
     Public Sub Each_Fill_Target_layout_is_read_back_by_OK_Target_Click_in_a_comma_culture()
         If Form1.Language Is Nothing Then Form1.Language = New String(300) {}
@@ -47,7 +21,7 @@ Public Class MathTests
                 ' Target_Lat/Lon and stops at its warning. The longitude needs the "-" on "-0".
                 For Each fill As Action(Of Double, Double) In New Action(Of Double, Double)() {AddressOf form.Fill_Target, AddressOf form.Fill_Target_Short, AddressOf form.Fill_Target_Deg}
                     fill(100.9999999, -0.123456)
-                    Assert.Equal("Invalid coordinates.|Warning;", MsgBoxes(Sub() Run(form, "OK_Target_Click", Nothing, EventArgs.Empty)))
+                    Assert.Equal({"Invalid coordinates.|Warning"}, Answering(Sub() Invoke(form, "OK_Target_Click", Nothing, EventArgs.Empty)))
                     Assert.InRange(form.Target_Lat, 100.999998, 101.000002)
                     Assert.InRange(form.Target_Lon, -0.123458, -0.123454)
                 Next
@@ -69,10 +43,10 @@ Public Class MathTests
                     Dim t(2) As Track_data
                     t(1).lat = 47 : t(1).lon = 19 : t(1).rec_date = 1000000000
                     t(2).lat = 48 : t(2).lon = 19 : t(2).rec_date = 1000003600
-                    GetType(Form1).GetField("T_positions", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, t)
+                    SetField(form, "T_positions", t)
                     form.t_max = 2
-                    Run(form, "Track_Length_Calc")
-                    Run(form, "Average_Speed_Calc")
+                    Invoke(form, "Track_Length_Calc")
+                    Invoke(form, "Average_Speed_Calc")
                     Assert.Equal(If(u = 0, 111194.93, 364812.75), form.Track_length, 6)
                     Assert.Equal(111.19, Math.Round(form.Average_speed, 2))
                 End Using
