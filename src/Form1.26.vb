@@ -496,10 +496,10 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Danish. GPS_Fix is compared with Language(89), so a "no fix" held in the old language is
-    ''' carried over into the new one.
+    ''' English or Danish, the languages whose files ship beside the program. GPS_Fix is compared
+    ''' with Language(89), so a "no fix" held in the old language is carried over into the new one.
     ''' </summary>
-    Private Sub MenuItem167_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem167.Click
+    Private Sub MenuItem167_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem7.Click, MenuItem167.Click
         Dim no_fix As Boolean = (GPS_Fix = Language(89))
         MenuItem7.Checked = False
         MenuItem102.Checked = False
@@ -511,8 +511,9 @@ Partial Public Class Form1
         MenuItem126.Checked = False
         MenuItem128.Checked = False
         MenuItem129.Checked = False
-        MenuItem167.Checked = True
-        Lang_file = "language_dan.txt"
+        MenuItem167.Checked = False
+        sender.Checked = True
+        Lang_file = If(sender Is MenuItem7, "language_eng.txt", "language_dan.txt")
         Lang_Load()
         If no_fix Then GPS_Fix = Language(89)
     End Sub

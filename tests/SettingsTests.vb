@@ -214,10 +214,11 @@ Public Class SettingsTests
                 form.MenuItem31.PerformClick()
                 Assert.Equal("Punktliste", form.Label12.Text)
             Finally
-                ' MenuItem7 (English) has no handler: back to English as the load does.
-                form.Lang_file = "language_eng.txt"
-                form.Lang_Load()
+                form.MenuItem7.PerformClick()
             End Try
+            Assert.True(form.MenuItem7.Checked)
+            Assert.False(form.MenuItem167.Checked)
+            Assert.Equal("Map", form.MenuItem66.Text)
         End Using
     End Sub
 
