@@ -29,8 +29,9 @@ Partial Public Class Form1
                     Try
                         reader = New StreamReader(OpenFileDialog6.FileName)
                         ' The first line is read and thrown away, so it is never parsed as a
-                        ' point.
+                        ' point, and the second too if the first contains "GPS".
                         line = reader.ReadLine()
+                        If line.IndexOf("GPS") > -1 Then line = reader.ReadLine()
                         Do
                             line = reader.ReadLine()
                             If Not line Is Nothing Then
