@@ -2,6 +2,8 @@
 ' NmeaParser reads a serial device with System.IO.Ports.SerialPort and hands each chunk of text
 ' to the program on the thread that created the parser. The device for COM<n> is the path in the
 ' environment variable BRABENEX_COM<n>, else /dev/ttyS<n-1>, so a pseudo-terminal can be the receiver.
+' Mono's SerialPort sets DTR/RTS when it opens, which a pseudo-terminal refuses ("Inappropriate
+' ioctl for device"); such a device is then read as a plain stream.
 Imports System.IO.Ports
 Imports System.Threading
 
@@ -32,7 +34,7 @@ Namespace GpsToolsNETcf
         Public Property BaudRate As Integer = 4800
 
         Private ReadOnly context As SynchronizationContext = SynchronizationContext.Current
-        Private port As SerialPort
+        Private port As IO.Stream
         Private reader As Thread
 
         Public Property PortEnabled As Boolean
@@ -42,15 +44,21 @@ Namespace GpsToolsNETcf
             Set(ByVal value As Boolean)
                 If value Then
                     If port IsNot Nothing Then Return
-                    Dim opened As New SerialPort(DevicePath(ComPort), BaudRate)
-                    opened.ReadTimeout = 500
-                    opened.Open()
+                    Dim opened As IO.Stream
+                    Try
+                        Dim serial As New SerialPort(DevicePath(ComPort), BaudRate)
+                        serial.ReadTimeout = 500
+                        serial.Open()
+                        opened = serial.BaseStream
+                    Catch ex As IO.IOException
+                        opened = New IO.FileStream(DevicePath(ComPort), IO.FileMode.Open, IO.FileAccess.Read)
+                    End Try
                     port = opened
                     reader = New Thread(AddressOf ReadLoop)
                     reader.IsBackground = True
                     reader.Start(opened)
                 ElseIf port IsNot Nothing Then
-                    Dim closing As SerialPort = port
+                    Dim closing As IO.Stream = port
                     port = Nothing
                     closing.Close()
                 End If
@@ -64,12 +72,12 @@ Namespace GpsToolsNETcf
         End Function
 
         Private Sub ReadLoop(ByVal state As Object)
-            Dim opened As SerialPort = DirectCast(state, SerialPort)
+            Dim opened As IO.Stream = DirectCast(state, IO.Stream)
             Dim buffer(4095) As Byte
             Do While port Is opened
                 Dim count As Integer
                 Try
-                    count = opened.BaseStream.Read(buffer, 0, buffer.Length)
+                    count = opened.Read(buffer, 0, buffer.Length)
                 Catch ex As TimeoutException
                     Continue Do
                 Catch ex As Exception
