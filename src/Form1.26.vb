@@ -158,6 +158,23 @@ Partial Public Class Form1
         If hemisphere = "S" Or hemisphere = "W" Then NMEA_Deg = -NMEA_Deg
     End Function
 
+    ''' <summary>
+    ''' Start and Stop on the main screen swap places as the other callers of GPS_StartRead and
+    ''' GPS_StopRead swap them (MenuItem40_Click); the GPS loop decodes what the port brings.
+    ''' </summary>
+    Private Sub Start_butt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Start_butt.Click
+        GPS_StartRead()
+        Start_butt.Visible = False
+        Stop_butt.Visible = True
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub Stop_butt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Stop_butt.Click
+        GPS_StopRead()
+        Start_butt.Visible = True
+        Stop_butt.Visible = False
+    End Sub
+
 #End Region
 
 #Region "Lists"

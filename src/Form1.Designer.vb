@@ -1269,7 +1269,6 @@ Partial Class Form1
         Me.Start_butt.Location = New System.Drawing.Point(176, 16)
         Me.Start_butt.Name = "Start_butt"
         Me.Start_butt.Size = New System.Drawing.Size(55, 20)
-        Me.Start_butt.Visible = False
         '
         'Stop_butt
         '
