@@ -119,14 +119,14 @@ Partial Public Class Form1
 
             Dim text As String
 
-            ' The arrival time divides distance by the mean of the current speed (km/h ÷ 3.6 gives
-            ' m/s) and Average_speed. Example: 36 km/h → 10 m/s, average 6 m/s → 8 m/s. Then 4000
-            ' m / 8 = 500 s is added to local time.
+            ' The arrival time divides distance by the mean of the current speed and Average_speed
+            ' (both km/h; ÷ 3.6 gives m/s). Example: 36 km/h → 10 m/s, average 21.6 km/h → 6 m/s,
+            ' mean 8 m/s. Then 4000 m / 8 = 500 s is added to local time.
             If Average_speed > 0 Then
                 If Unit = 0 Then
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / ((GPS_Speed / 3.6 + Average_speed) / 2)), 0)), "HH:mm:ss")
+                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
                 Else
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / 3.28083990 / ((GPS_Speed / 3.6 + Average_speed) / 2)), 0)), "HH:mm:ss")
+                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / 3.28083990 / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
                 End If
             ElseIf GPS_Speed > 0 Then
                 If Unit = 0 Then

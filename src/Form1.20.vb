@@ -154,14 +154,14 @@ Partial Public Class Form1
         If Average_speed > 0 And GPS_Valid_Data > 0 And Target_type = 2 And Map_target_id > 0 Then
             If Unit = 0 Then
                 ' The speed used for the arrival time is the mean of the current speed and the
-                ' route average, both in m/s. For example, 36 km/h is 10 m/s; with an average of 6
-                ' m/s the mean is 8 m/s, so 4800 m remaining gives 600 s and an arrival 10 minutes
-                ' from now.
-                arrival_time = Format(DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round(tot_distance / ((GPS_Speed / 3.6 + Average_speed) / 2), 0)), "HH:mm:ss")
+                ' track average, both km/h turned to m/s. For example, 36 km/h is 10 m/s; with an
+                ' average of 21.6 km/h (6 m/s) the mean is 8 m/s, so 4800 m remaining gives 600 s
+                ' and an arrival 10 minutes from now.
+                arrival_time = Format(DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round(tot_distance / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2), 0)), "HH:mm:ss")
             Else
                 ' Here distances are in feet, so they are turned into meters before being divided
                 ' by a speed in m/s.
-                arrival_time = Format(DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round(tot_distance / 3.2808399 / ((GPS_Speed / 3.6 + Average_speed) / 2), 0)), "HH:mm:ss")
+                arrival_time = Format(DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round(tot_distance / 3.2808399 / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2), 0)), "HH:mm:ss")
             End If
         ElseIf GPS_Speed > 0 And GPS_Valid_Data > 0 And Target_type = 2 And Map_target_id > 0 Then
             If Unit = 0 Then
