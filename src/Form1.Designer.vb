@@ -806,7 +806,7 @@ Partial Class Form1
         '
         'MenuItem85
         '
-        Me.MenuItem85.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem31, Me.MenuItem140, Me.MenuItem65, Me.MenuItem52, Me.MenuItem151, Me.MenuItem76, Me.MenuItem144, Me.MenuItem57, Me.MenuItem107})
+        Me.MenuItem85.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem31, Me.MenuItem140, Me.MenuItem65, Me.MenuItem52, Me.MenuItem151, Me.MenuItem76, Me.MenuItem144, Me.MenuItem57, Me.MenuItem107, Me.MenuItem141})
         Me.MenuItem85.Index = 3
         Me.MenuItem85.Text = "Navigation"
         '
@@ -1049,6 +1049,11 @@ Partial Class Form1
         '
         Me.MenuItem140.Index = 1
         Me.MenuItem140.Text = "Geocaches"
+        '
+        'MenuItem141
+        '
+        Me.MenuItem141.Index = 9
+        Me.MenuItem141.Text = "Save waypoints as..."
         '
         'MenuItem143
         '
@@ -2203,6 +2208,10 @@ Partial Class Form1
         'SaveFileDialog1
         '
         Me.SaveFileDialog1.Filter = "Track (*.trk)|*.trk"
+        '
+        'SaveFileDialog4
+        '
+        Me.SaveFileDialog4.Filter = "GPX waypoints (*.gpx)|*.gpx"
         '
         'SaveFileDialog5
         '
