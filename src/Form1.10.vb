@@ -445,7 +445,7 @@ Partial Public Class Form1
             ' The area is filled only when the polygon is closed, meaning the last point equals
             ' the first in lon, lat and alt. More than 3 points are required, so a triangle plus
             ' its closing point is the smallest shape filled.
-            If Area_point_num > 3 AndAlso Show_Area_calc And Map_calibrated = True And Area_point_lon(Area_point_num - 1) = Area_point_lon(0) And Area_point_lat(Area_point_num - 1) = Area_point_lat(0) And Area_point_alt(Area_point_num - 1) = Area_point_alt(0) Then
+            If Area_point_num > 3 AndAlso (Show_Area_calc And Map_calibrated = True And Area_point_lon(Area_point_num - 1) = Area_point_lon(0) And Area_point_lat(Area_point_num - 1) = Area_point_lat(0) And Area_point_alt(Area_point_num - 1) = Area_point_alt(0)) Then
                 Dim PolyArray(Area_point_num - 1) As Point
                 Dim AreaFillBrush As SolidBrush
                 AreaFillBrush = New SolidBrush(Color.Blue)
