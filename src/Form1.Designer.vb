@@ -1434,7 +1434,6 @@ Partial Class Form1
         Me.Panel2.Controls.Add(Me.Area_End)
         Me.Panel2.Controls.Add(Me.Butt_3D)
         Me.Panel2.Controls.Add(Me.Butt_2D)
-        Me.Panel2.Controls.Add(Me.Terra_About)
         Me.Panel2.Controls.Add(Me.Map_Base)
         Me.Panel2.Location = New System.Drawing.Point(0, 0)
         Me.Panel2.Name = "Panel2"
@@ -2058,10 +2057,10 @@ Partial Class Form1
         '
         'Terra_About
         '
-        Me.Terra_About.Image = New System.Drawing.Bitmap(240, 18)
-        Me.Terra_About.Location = New System.Drawing.Point(0, 122)
+        Me.Terra_About.Image = New System.Drawing.Bitmap(240, 268)
+        Me.Terra_About.Location = New System.Drawing.Point(0, 0)
         Me.Terra_About.Name = "Terra_About"
-        Me.Terra_About.Size = New System.Drawing.Size(240, 18)
+        Me.Terra_About.Size = New System.Drawing.Size(240, 268)
         Me.Terra_About.Visible = False
         '
         'Map_Base
@@ -2216,6 +2215,7 @@ Partial Class Form1
         '
         Me.ClientSize = New System.Drawing.Size(240, 294)
         Me.Controls.Add(Me.About_screen)
+        Me.Controls.Add(Me.Terra_About)
         Me.Controls.Add(Me.Reg_OK)
         Me.Controls.Add(Me.TextBox10)
         Me.Controls.Add(Me.TextBox11)
