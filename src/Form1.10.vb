@@ -1323,11 +1323,12 @@ Partial Public Class Form1
                     ' Network errors fall to the outer empty Catch, so the next frame outside the
                     ' map tries again. A response that cannot be decoded turns download mode off
                     ' at 1158 instead.
-                    If Not MyMap Is Nothing Then
-                        MyMap.Dispose()
-                    End If
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap((response.GetResponseStream()))
+                        ' Copied, so that a reply that is no picture fails here (Mono decodes it
+                        ' lazily) and the old map is freed only once the new one is good.
+                        MyMap = New Bitmap(New Bitmap((response.GetResponseStream())))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         ' The image is calibrated corner to corner: Set1 is pixel 0,0 at the
                         ' north-west and Set2 is the bottom-right at the south-east. Map_scale is
                         ' 1 because the image arrives at the requested pixel size.
@@ -1379,11 +1380,10 @@ Partial Public Class Form1
                     Dim request As HttpWebRequest = WebRequest.Create(address_text)
                     request.Timeout = 20000
                     Dim response As HttpWebResponse = request.GetResponse
-                    If Not MyMap Is Nothing Then
-                        MyMap.Dispose()
-                    End If
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap((response.GetResponseStream()))
+                        MyMap = New Bitmap(New Bitmap((response.GetResponseStream())))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         Set1_x = 0
                         Set1_y = 0
                         Set2_x = 600
@@ -1427,11 +1427,10 @@ Partial Public Class Form1
                     Dim request As HttpWebRequest = WebRequest.Create(address_text)
                     request.Timeout = 25000
                     Dim response As HttpWebResponse = request.GetResponse
-                    If Not MyMap Is Nothing Then
-                        MyMap.Dispose()
-                    End If
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap((response.GetResponseStream()))
+                        MyMap = New Bitmap(New Bitmap((response.GetResponseStream())))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         Set1_x = 0
                         Set1_y = 0
                         Set2_x = 700

@@ -329,11 +329,12 @@ Partial Public Class Form1
                     Dim myWebRequest As HttpWebRequest = HttpWebRequest.Create(terra_query)
                     myWebRequest.Timeout = 10000
                     myWebResponse = myWebRequest.GetResponse
-                    ' The old bitmap is disposed before decoding. If decoding fails, MyMap stays
-                    ' disposed and online mode is turned off.
-                    If Not MyMap Is Nothing Then MyMap.Dispose()
+                    ' The old bitmap is freed only once the new one is decoded (copied, since Mono
+                    ' decodes lazily). If decoding fails, MyMap stays and online mode is turned off.
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap(myWebResponse.GetResponseStream)
+                        MyMap = New Bitmap(New Bitmap(myWebResponse.GetResponseStream))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         ' The calibration points are the image corners: top-left at the west and
                         ' north edges, bottom-right at the east and south edges.
                         Set1_x = 0
@@ -378,9 +379,10 @@ Partial Public Class Form1
                     Dim myWebRequest As HttpWebRequest = HttpWebRequest.Create(expedia_query)
                     myWebRequest.Timeout = 20000
                     myWebResponse = myWebRequest.GetResponse
-                    If Not MyMap Is Nothing Then MyMap.Dispose()
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap(myWebResponse.GetResponseStream)
+                        MyMap = New Bitmap(New Bitmap(myWebResponse.GetResponseStream))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         Set1_x = 0
                         Set1_y = 0
                         Set2_x = 600
@@ -423,9 +425,10 @@ Partial Public Class Form1
                     Dim myWebRequest As HttpWebRequest = HttpWebRequest.Create(hungary_query)
                     myWebRequest.Timeout = 25000
                     myWebResponse = myWebRequest.GetResponse
-                    If Not MyMap Is Nothing Then MyMap.Dispose()
+                    Dim old_map As Bitmap = MyMap
                     Try
-                        MyMap = New Bitmap(myWebResponse.GetResponseStream)
+                        MyMap = New Bitmap(New Bitmap(myWebResponse.GetResponseStream))
+                        If Not old_map Is Nothing Then old_map.Dispose()
                         Set1_x = 0
                         Set1_y = 0
                         Set2_x = 700
