@@ -43,13 +43,7 @@ Public Class MapTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Mono's file dialog opens in the folder it was last used in, often the temp folder, and reads
-    ''' the start of each file there: a named pipe a dotnet process leaves there blocks that read for
-    ''' good. So the dialog starts in the test folder; the typed path may lead anywhere.
-    ''' </summary>
     Private Shared Function OpenMap(ByVal form As Form1, ByVal map As String) As List(Of String)
-        form.OpenFileDialog2.InitialDirectory = AppDomain.CurrentDomain.BaseDirectory
         Return Answering(Sub() form.MenuItem25.PerformClick(), map)
     End Function
 

@@ -13,6 +13,12 @@ Public Module Ui
     Public Function Start(Optional ByVal demo As Boolean = True) As Form1
         Directory.CreateDirectory("\Windows")
         Dim form As New Form1()
+        ' Mono's file dialog opens in the folder it was last used in and reads the start of each
+        ' file there; a named pipe that a dotnet process leaves in the temp folder blocks that read
+        ' for good. So every dialog starts in the test folder; the typed path may lead anywhere.
+        For Each dialog As FieldInfo In GetType(Form1).GetFields(Flags)
+            If GetType(FileDialog).IsAssignableFrom(dialog.FieldType) Then CType(dialog.GetValue(form), FileDialog).InitialDirectory = AppDomain.CurrentDomain.BaseDirectory
+        Next
         form.Show()
         Application.DoEvents()
         If demo Then
