@@ -507,7 +507,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub MenuItem65_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem65.Click
+    Private Sub MenuItem65_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem65.Click, MenuItem157.Click
 
         'Tunning alternative Target (WayPoint)
         Get_pos_in_progress = False

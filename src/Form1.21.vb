@@ -169,7 +169,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItem147_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem147.Click
+    Private Sub MenuItem147_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem147.Click, MenuItem164.Click
         Get_pos_in_progress = False
         Hide_All(False)
         Panel1.Visible = True

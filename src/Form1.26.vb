@@ -256,14 +256,6 @@ Partial Public Class Form1
         Return p
     End Function
 
-    Private Sub MenuItem157_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem157.Click
-        MenuItem65_Click(sender, e)
-    End Sub
-
-    Private Sub MenuItem164_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem164.Click
-        MenuItem147_Click(sender, e)
-    End Sub
-
     ''' <summary>
     ''' Saves the own waypoints to a file of the user's choice; FilterIndex passes the chosen filter
     ''' on to the writer, as MenuItem146 does for the route. Stored waypoints are read first, as
@@ -294,13 +286,6 @@ Partial Public Class Form1
         Compass_big.Visible = True
         Pos_view_back.Visible = True
         Display_Target_Big()
-    End Sub
-
-    ''' <summary>
-    ''' A tap on the big compass goes back to the small one, as its Back button does.
-    ''' </summary>
-    Private Sub Compass_big_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Compass_big.Click
-        Pos_view_back_Click(sender, e)
     End Sub
 
 #End Region

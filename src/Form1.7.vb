@@ -699,7 +699,7 @@ Partial Public Class Form1
     ''' Back first leaves the big compass, then returns to the map if it was the caller, otherwise
     ''' reopens the point list.
     ''' </summary>
-    Private Sub Pos_view_back_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Pos_view_back.Click
+    Private Sub Pos_view_back_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Pos_view_back.Click, Compass_big.Click
         If Compass_big.Visible = True Then
             Panel3.Visible = True
             Panel1.Visible = False
