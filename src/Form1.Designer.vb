@@ -1271,7 +1271,7 @@ Partial Class Form1
         '
         Me.Start_butt.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Start_butt.Image = New System.Drawing.Bitmap(55, 20)
-        Me.Start_butt.Location = New System.Drawing.Point(176, 16)
+        Me.Start_butt.Location = New System.Drawing.Point(176, 0)
         Me.Start_butt.Name = "Start_butt"
         Me.Start_butt.Size = New System.Drawing.Size(55, 20)
         '
@@ -1279,7 +1279,7 @@ Partial Class Form1
         '
         Me.Stop_butt.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Stop_butt.Image = New System.Drawing.Bitmap(55, 20)
-        Me.Stop_butt.Location = New System.Drawing.Point(176, 16)
+        Me.Stop_butt.Location = New System.Drawing.Point(176, 0)
         Me.Stop_butt.Name = "Stop_butt"
         Me.Stop_butt.Size = New System.Drawing.Size(55, 20)
         Me.Stop_butt.Visible = False
