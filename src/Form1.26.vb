@@ -186,9 +186,6 @@ Partial Public Class Form1
     Private Sub ComboBox3_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox3.SelectedIndexChanged
         active_wp_subtype = ComboBox3.SelectedIndex
         ListView1_upload()
-        ListView1.Height = l_height * is_PDA_VGA
-        ListView1.Top = l_top * is_PDA_VGA
-        ListView1.Visible = True
     End Sub
 
     ''' <summary>
