@@ -51,7 +51,7 @@ Partial Public Class Form1
             xml_count = fInfo.Length
             '--------------------------------
             If app_mode = 0 Then t_max = 0
-            inTrackpoint = inName = in_some = inEle = inDesc = inTime = inSpeed = inInterval = False
+            inTrackpoint = False : inName = False : in_some = False : inEle = False : inDesc = False : inTime = False : inSpeed = False : inInterval = False
             ' Files of 10 bytes or less are not parsed, and the list keeps whatever the app_mode
             ' rule above left in it.
             If xml_count > 10 Then
@@ -176,7 +176,7 @@ Partial Public Class Form1
             xml_count = fInfo.Length
             '--------------------------------
             If app_mode = 0 Then r_max = 0
-            inTrackpoint = inName = in_some = inEle = inDesc = inTime = inSpeed = False
+            inTrackpoint = False : inName = False : in_some = False : inEle = False : inDesc = False : inTime = False : inSpeed = False
             If xml_count > 10 Then
                 While xmlFile.Read()
                     Select Case xmlFile.NodeType

@@ -15,7 +15,7 @@ Public Class RouteTests
     Public Sub A_recorded_trk_and_a_gpx_track_are_appended_and_simplify_drops_the_straight_middle_point()
         Dim trk As String = Write(".trk", Recorded & "47.5;19;105.5;12.3;1152805115" & vbCrLf & "47.505;19;106;12.3;1152805145" & vbCrLf &
             "47.51;19;107;12.3;2006-07-13 15:39:35" & vbCrLf & "47.51;19.02;108;30;1152805235" & vbCrLf)
-        Dim gpx As String = Write(".gpx", "<?xml version=""1.0""?>" & vbCrLf & "<gpx><trk><trkseg><trkpt lat=""47.52"" lon=""19.02""><ele>109.5</ele>" &
+        Dim gpx As String = Write(".gpx", "<?xml version=""1.0""?>" & vbCrLf & "<gpx version=""1.1""><metadata><time>2006-07-13T16:00:00Z</time></metadata><trk><trkseg><trkpt lat=""47.52"" lon=""19.02""><ele>109.5</ele>" &
             "<time>2006-07-13T15:42:35Z</time><speed>20.5</speed></trkpt></trkseg></trk></gpx>")
         Try
             Using form As Form1 = Ui.Start()
@@ -45,7 +45,8 @@ Public Class RouteTests
                 t = Field(form, "T_positions")
                 Assert.Equal(4, form.t_max)
                 Assert.Equal({47.52, 19.02, 109.5, 20.5}, {t(4).lat, t(4).lon, t(4).alt, t(4).speed})
-                Assert.Equal(1152805355L, t(4).rec_date)
+                ' The file's own time (metadata) is no point's time.
+                Assert.Equal({1152805235L, 1152805355L}, {t(3).rec_date, t(4).rec_date})
             End Using
         Finally
             File.Delete(trk) : File.Delete(gpx)
