@@ -333,13 +333,13 @@ Partial Public Class Form1
                 Next
             End If
 
-            ' Drawing the bitmap onto itself with negative width and height mirrors both axes,
+            ' Drawing a copy of the bitmap onto it with negative width and height mirrors both axes,
             ' which is a 180-degree turn. It happens after the map and coverage rectangles but
             ' before any overlay. Overlays are instead placed through Rotated_x/Rotated_y, so
             ' their text stays upright.
             If Auto_Flip = 1 And Map_rotate_angle = 180 And Blank_map = 0 Then
                 Dim PanelImage As Bitmap
-                PanelImage = map_offscreen
+                PanelImage = New Bitmap(map_offscreen)
                 trackorig.X = 0
                 trackorig.Y = 0
                 trackorig.Width = Map_Base.Width
@@ -349,6 +349,7 @@ Partial Public Class Form1
                 trackdest.Width = 0 - Map_Base.Width
                 trackdest.Height = 0 - Map_Base.Height
                 g.DrawImage(PanelImage, trackdest, trackorig, GraphicsUnit.Pixel)
+                PanelImage.Dispose()
             End If
 
             ' AREA CALCULATION POLYGON
@@ -715,7 +716,7 @@ Partial Public Class Form1
                                 ' Icons are read from Icons\<type>.png on every frame, and the
                                 ' previous bitmap is disposed first. A missing or unreadable file
                                 ' falls back to the plain square drawn in the Catch.
-                                MyIcon = New Bitmap(App_path & "\Icons\" & G_positions(g_index).type & ".png")
+                                MyIcon = New Bitmap(IO.Path.Combine(IO.Path.Combine(App_path, "Icons"), G_positions(g_index).type & ".png"))
                                 printAttr.SetColorKey(MyIcon.GetPixel(0, 0), MyIcon.GetPixel(0, 0))
                                 ' In the tilted view icons keep their own size, because the
                                 ' stretch at 1032 already enlarges them.
@@ -770,7 +771,7 @@ Partial Public Class Form1
                                 If Not MyIcon Is Nothing Then
                                     MyIcon.Dispose()
                                 End If
-                                MyIcon = New Bitmap(App_path & "\Icons\" & M_positions(m_index).type & ".png")
+                                MyIcon = New Bitmap(IO.Path.Combine(IO.Path.Combine(App_path, "Icons"), M_positions(m_index).type & ".png"))
                                 printAttr.SetColorKey(MyIcon.GetPixel(0, 0), MyIcon.GetPixel(0, 0))
                                 If is_map_perspective = 1 Or is_icon_big = 0 Then
                                     trackdest = New Rectangle(Map_indicator_X_long - MyIcon.Width / 2, Map_indicator_Y_long - MyIcon.Height / 2, MyIcon.Width, MyIcon.Height)

@@ -225,15 +225,20 @@ Public Class MapTests
                 ' Heading south: with auto-flip on, the map turns upside down.
                 Fix(form, 45.1, 11, 180)
                 Assert.Equal(0, form.Map_rotate_angle)
+                Using g As Graphics = Graphics.FromImage(form.MyMap)
+                    g.FillRectangle(Brushes.Red, 0, 0, 200, 300) ' the half west of the view's centre
+                End Using
                 form.MenuItem53.PerformClick()
                 Assert.Equal({1, 1, 180}, {form.Auto_Flip, -CInt(form.MenuItem53.Checked), form.Map_rotate_angle})
+                Assert.Equal({Color.Green.ToArgb(), Color.Green.ToArgb(), Color.Red.ToArgb(), Color.Red.ToArgb()},
+                             {Pixel(form, 30, 30), Pixel(form, 30, 130), Pixel(form, 210, 60), Pixel(form, 210, 130)})
                 form.MenuItem53.PerformClick()
 
                 ' The centre's latitude and longitude are shown in a white box at the top.
                 Assert.Equal(Color.White.ToArgb(), Pixel(form, 112, 13))
                 form.MenuItem168.PerformClick()
                 Assert.Equal({0, 0}, {form.show_latlon, -CInt(form.MenuItem168.Checked)})
-                Assert.Equal(Color.Green.ToArgb(), Pixel(form, 112, 13))
+                Assert.Equal(Color.Red.ToArgb(), Pixel(form, 112, 13))
                 form.MenuItem94.PerformClick()
                 Assert.Equal({0, 0}, {form.Show_icon, -CInt(form.MenuItem94.Checked)})
                 form.MenuItem148.PerformClick()
@@ -316,6 +321,31 @@ Public Class MapTests
             Fix(form, 0.0001, 0.0001, 90)
             Assert.Equal(90, form.Map_rotate_angle)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Icons_beside_the_program_stand_for_the_waypoints_until_MenuItem94_turns_them_off()
+        Dim icons As String = Path.Combine(Form1.GetAppPath(), "Icons")
+        Directory.CreateDirectory(icons)
+        Using icon As New Bitmap(9, 9), g As Graphics = Graphics.FromImage(icon)
+            g.Clear(Color.Blue)
+            icon.SetPixel(0, 0, Color.Magenta) ' the colour key, drawn transparent
+            icon.Save(Path.Combine(icons, "Hotel.png"), Imaging.ImageFormat.Png)
+        End Using
+        Try
+            WithMap(
+                Sub(form, map)
+                    Dim marks() As Position_data = Field(form, "M_positions")
+                    marks(1).name = "" : marks(1).type = "Hotel" : marks(1).lat = 45.1 : marks(1).lon = 10.5
+                    form.m_max = 1
+                    form.MenuItem94.PerformClick()
+                    Assert.Equal({Color.White.ToArgb(), Color.Green.ToArgb()}, {Pixel(form, 66, 87), Pixel(form, 70, 91)})
+                    form.MenuItem94.PerformClick()
+                    Assert.Equal(Color.Blue.ToArgb(), Pixel(form, 70, 91))
+                End Sub)
+        Finally
+            Directory.Delete(icons, True)
+        End Try
     End Sub
 
 #End Region
