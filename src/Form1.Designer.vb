@@ -1271,7 +1271,7 @@ Partial Class Form1
         '
         Me.Start_butt.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Start_butt.Image = New System.Drawing.Bitmap(55, 20)
-        Me.Start_butt.Location = New System.Drawing.Point(176, 0)
+        Me.Start_butt.Location = New System.Drawing.Point(181, 200)
         Me.Start_butt.Name = "Start_butt"
         Me.Start_butt.Size = New System.Drawing.Size(55, 20)
         '
@@ -1279,7 +1279,7 @@ Partial Class Form1
         '
         Me.Stop_butt.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Stop_butt.Image = New System.Drawing.Bitmap(55, 20)
-        Me.Stop_butt.Location = New System.Drawing.Point(176, 0)
+        Me.Stop_butt.Location = New System.Drawing.Point(181, 200)
         Me.Stop_butt.Name = "Stop_butt"
         Me.Stop_butt.Size = New System.Drawing.Size(55, 20)
         Me.Stop_butt.Visible = False
@@ -1372,6 +1372,7 @@ Partial Class Form1
         Me.Panel1.Controls.Add(Me.Label9)
         Me.Panel1.Controls.Add(Me.Label10)
         Me.Panel1.Controls.Add(Me.Label11)
+        Me.Panel1.Controls.Add(Me.ListView1)
         Me.Panel1.Controls.Add(Me.Label1)
         Me.Panel1.Controls.Add(Me.Label15)
         Me.Panel1.Controls.Add(Me.Label5)
@@ -1388,7 +1389,6 @@ Partial Class Form1
         Me.Panel1.Controls.Add(Me.Label28)
         Me.Panel1.Controls.Add(Me.Label8)
         Me.Panel1.Controls.Add(Me.Label29)
-        Me.Panel1.Controls.Add(Me.ListView1)
         Me.Panel1.Controls.Add(Me.TreeView1)
         Me.Panel1.Controls.Add(Me.Label18)
         Me.Panel1.Controls.Add(Me.Label19)
