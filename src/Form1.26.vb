@@ -364,6 +364,78 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
+    ''' Map_pan and Map_tap sit on the same spot: Map_pan turns a drag into panning (tap mode 4),
+    ''' Map_tap brings back the tap menu (tap mode 1).
+    ''' </summary>
+    Private Sub Map_pan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Map_pan.Click
+        Map_tap_mode = 4
+        Display_map_frame()
+    End Sub
+
+    Private Sub Map_tap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Map_tap.Click
+        Map_tap_mode = 1
+        Display_map_frame()
+    End Sub
+
+    Private Sub MenuItem127_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem127.Click
+        If Auto_select = 1 Then
+            Auto_select = 0
+            MenuItem127.Checked = False
+        Else
+            Auto_select = 1
+            MenuItem127.Checked = True
+        End If
+        If Map_Base.Visible = True Then Display_Map()
+    End Sub
+
+    ''' <summary>
+    ''' A blank canvas in place of the map. Switched off, the open map is calibrated again from its
+    ''' reference points, as on opening it.
+    ''' </summary>
+    Private Sub MenuItem111_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem111.Click
+        If Blank_map = 1 Then
+            Blank_map = 0
+            MenuItem111.Checked = False
+        Else
+            Blank_map = 1
+            MenuItem111.Checked = True
+        End If
+        If Map_Base.Visible = True Then
+            If Blank_map = 0 Then Map_settings()
+            ShowMyMap()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Loads the other map the tap menu offers for the tapped place, as Display_Map loads Best_map,
+    ''' and centres it on that place.
+    ''' </summary>
+    Private Sub Map_label4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Map_label4.Click
+        Map_fname = Available_maps_name(Man_load_map)
+        Try
+            Dim MapImageDetails As New System.IO.StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+            Set1_x = CInt(MapImageDetails.ReadLine)
+            Set1_y = CInt(MapImageDetails.ReadLine)
+            Set2_x = CInt(MapImageDetails.ReadLine)
+            Set2_y = CInt(MapImageDetails.ReadLine)
+            Set1_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set1_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set2_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set2_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Map_width = CInt(MapImageDetails.ReadLine)
+            Map_height = CInt(MapImageDetails.ReadLine)
+            MapImageDetails.Close()
+            If Map_scale > 8 Then Map_scale = 1
+            Map_settings()
+        Catch
+        End Try
+        ShowMyMap()
+        cx = Map_Base.Size.Width / 2 - (Map_target_lon - Map_lon_ref) * Pix_x_2_Lon
+        cy = Map_Base.Size.Height / 2 - (Map_lat_ref - Map_target_lat) * Pix_y_2_Lat
+        Display_Map()
+    End Sub
+
+    ''' <summary>
     ''' Ends a tap on Map_Base: a press held longer than the interval no longer re-centres the map
     ''' on release (Map_Base_MouseUp, pan mode) but pans it.
     ''' </summary>

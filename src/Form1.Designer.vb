@@ -575,6 +575,11 @@ Partial Class Form1
         Me.MenuItem38.Index = 11
         Me.MenuItem38.Text = "Online map type"
         '
+        'MenuItem5
+        '
+        Me.MenuItem5.Index = 12
+        Me.MenuItem5.Text = "About online map"
+        '
         'MenuItem39
         '
         Me.MenuItem39.Index = 0
@@ -707,7 +712,7 @@ Partial Class Form1
         '
         'MenuItem66
         '
-        Me.MenuItem66.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem61, Me.MenuItem25, Me.MenuItem165, Me.MenuItem64, Me.MenuItem59, Me.MenuItem127, Me.MenuItem111, Me.MenuItem150, Me.MenuItem53, Me.MenuItem55, Me.MenuItem3, Me.MenuItem38})
+        Me.MenuItem66.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem61, Me.MenuItem25, Me.MenuItem166, Me.MenuItem64, Me.MenuItem59, Me.MenuItem127, Me.MenuItem111, Me.MenuItem150, Me.MenuItem53, Me.MenuItem55, Me.MenuItem3, Me.MenuItem38, Me.MenuItem5})
         Me.MenuItem66.Index = 2
         Me.MenuItem66.Text = "Map"
         '
@@ -1132,10 +1137,10 @@ Partial Class Form1
         Me.MenuItem164.Index = 1
         Me.MenuItem164.Text = "New route point"
         '
-        'MenuItem165
+        'MenuItem166
         '
-        Me.MenuItem165.Index = 2
-        Me.MenuItem165.Text = "Map folder..."
+        Me.MenuItem166.Index = 2
+        Me.MenuItem166.Text = "Map folder..."
         '
         'MenuItem167
         '

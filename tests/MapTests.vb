@@ -102,7 +102,7 @@ Public Class MapTests
             WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & first_line.Result.Split(":"c).Last())
             WithMap(Sub(form, map)
                         form.MenuItem59.PerformClick() ' centred on the GPS position
-                        form.Auto_select = 1 ' ini line 23; its menu item MenuItem127 has no handler
+                        form.MenuItem127.PerformClick()
                         form.MenuItem3.PerformClick()
                         Assert.True(form.MenuItem3.Checked)
                         test(form)
@@ -250,7 +250,8 @@ Public Class MapTests
     Public Sub Timer10_a_press_held_past_it_pans_by_the_drag_a_short_one_recentres()
         WithMap(
             Sub(form, map)
-                form.Map_tap_mode = 4 ' pan mode; its button Map_pan has no handler
+                Click(form.Map_pan)
+                Assert.Equal({4, 0, 1}, {form.Map_tap_mode, -CInt(form.Map_pan.Visible), -CInt(form.Map_tap.Visible)})
                 Mouse(form, "Down", 100, 50)
                 Assert.True(form.Timer10.Enabled)
                 Mouse(form, "Up", 100, 50)
@@ -260,6 +261,8 @@ Public Class MapTests
                 Assert.False(form.Timer10.Enabled)
                 Mouse(form, "Up", 130, 50)
                 Assert.Equal({-30L, -38L}, {form.cx, form.cy})
+                Click(form.Map_tap)
+                Assert.Equal({1, 1}, {form.Map_tap_mode, -CInt(form.Map_pan.Visible)})
             End Sub)
     End Sub
 
@@ -281,6 +284,7 @@ Public Class MapTests
                     End Using
                     IO.File.WriteAllLines(Path.Combine(folder, "b.gmi"), {"0", "0", "200", "200", "19.0", "48.0", "21.0", "46.0", "200", "200", other})
 
+                    Assert.Same(form.MenuItem66, form.MenuItem166.Parent)
                     form.MenuItem166.PerformClick()
                     Assert.True(form.TreeView1.Visible)
                     Dim node As TreeNode = form.TreeView1.Nodes(0)
@@ -296,7 +300,7 @@ Public Class MapTests
 
                     Assert.Empty(Answering(Sub() form.MenuItem61.PerformClick()))
                     form.MenuItem59.PerformClick()
-                    form.Auto_select = 1 ' ini line 23; its menu item MenuItem127 has no handler
+                    form.MenuItem127.PerformClick()
                     Fix(form, 47, 20)
                     Assert.Equal(other, form.Map_fname)
                     Assert.Equal({48.0, 19.0, 100.0}, {form.Map_lat_ref, form.Map_lon_ref, form.Pix_x_2_Lon})
@@ -309,18 +313,21 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job24_the_blank_map_is_a_white_canvas_that_turns_heading_up()
-        Using form As Form1 = Ui.Start()
-            form.Blank_map = 1 ' ini line 22; its menu item MenuItem111 has no handler
-            Assert.Empty(Answering(Sub() form.MenuItem61.PerformClick()))
-            Assert.True(form.Map_Base.Visible)
-            Assert.True(form.Map_calibrated)
-            Assert.Equal({86700.0, 120000.0}, {form.Pix_x_2_Lon, form.Pix_y_2_Lat})
-            Assert.Equal(Color.White.ToArgb(), Pixel(form, 30, 60))
-            form.MenuItem53.PerformClick()
-            Fix(form, 0.0001, 0.0001, 90)
-            Assert.Equal(90, form.Map_rotate_angle)
-        End Using
+    Public Sub Job24_the_blank_map_is_a_white_canvas_that_turns_heading_up_and_gives_the_map_back()
+        WithMap(
+            Sub(form, map)
+                form.MenuItem111.PerformClick()
+                Assert.True(form.Map_Base.Visible)
+                Assert.Equal({86700.0, 120000.0}, {form.Pix_x_2_Lon, form.Pix_y_2_Lat})
+                Assert.Equal(Color.White.ToArgb(), Pixel(form, 30, 60))
+                form.MenuItem53.PerformClick()
+                Fix(form, 0.0001, 0.0001, 90)
+                Assert.Equal(90, form.Map_rotate_angle)
+                form.MenuItem53.PerformClick()
+                form.MenuItem111.PerformClick()
+                Assert.Equal({0, 100.0, 400.0}, {form.Blank_map, form.Pix_x_2_Lon, form.Pix_y_2_Lat})
+                Assert.Equal(Color.Green.ToArgb(), Pixel(form, 30, 60))
+            End Sub)
     End Sub
 
     <Fact>
@@ -345,6 +352,31 @@ Public Class MapTests
                 End Sub)
         Finally
             Directory.Delete(icons, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub A_tap_offers_the_finer_map_of_the_place_and_Map_label4_opens_it_centred_there()
+        Dim folder As String = TempFile("")
+        Try
+            WithMap(
+                Sub(form, map)
+                    ' Map B: 200 x 200 px over 10..11E, 45.2..45.0N, twice as fine as the open map.
+                    Directory.CreateDirectory(folder)
+                    Dim other As String = Path.Combine(folder, "b.png")
+                    Using b As New Bitmap(200, 200)
+                        b.Save(other, Imaging.ImageFormat.Png)
+                    End Using
+                    IO.File.WriteAllLines(Path.Combine(folder, "b.gmi"), {"0", "0", "200", "200", "10.0", "45.2", "11.0", "45.0", "200", "200"})
+                    form.ProcessDirectory(folder)
+                    Assert.Contains("b", Tap(form, 70, 91))
+                    form.Map_label4.PerformClick()
+                    Assert.Equal(other, form.Map_fname)
+                    Assert.Equal({200.0, 1000.0}, {form.Pix_x_2_Lon, Math.Round(form.Pix_y_2_Lat, 6)})
+                    Assert.Equal({45.1, 10.5}, Centre(form))
+                End Sub)
+        Finally
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
         End Try
     End Sub
 
@@ -397,6 +429,7 @@ Public Class MapTests
             form.MenuItem3.PerformClick()
             form.MenuItem3.PerformClick()
             Assert.Equal({0, 0}, {form.Terra_image_mode, -CInt(form.MenuItem3.Checked)})
+            Assert.Same(form.MenuItem66, form.MenuItem5.Parent)
             form.MenuItem5.PerformClick()
             Assert.True(form.Terra_About.Visible)
             Assert.False(form.Main_menu.Visible)
