@@ -755,8 +755,12 @@ Partial Public Class Form1
                     End If
                 Next
 
-                ' Same drawing as above for M positions. Arrays are read from index 1 to m_max,
-                ' and the fallback square is green.
+                ' Same drawing as above for M positions, read from mypos.gpx on first need. Arrays
+                ' are read from index 1 to m_max, and the fallback square is green.
+                If Not is_waypoints_loaded Then
+                    Parse_My_waypoints_from_gpx(ProgressBar1)
+                    is_waypoints_loaded = True
+                End If
                 For m_index = 1 To m_max
                     Map_indicator_X_long = (M_positions(m_index).lon - Map_lon_ref) * Pix_x_2_Lon + CX
                     Map_indicator_Y_long = (Map_lat_ref - M_positions(m_index).lat) * Pix_y_2_Lat + CY

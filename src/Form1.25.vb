@@ -66,6 +66,10 @@ Partial Public Class Form1
         ListView1.Items.Clear()
         Select Case active_wp_type
             Case 0
+                If Not is_waypoints_loaded Then
+                    Parse_My_waypoints_from_gpx(ProgressBar1)
+                    is_waypoints_loaded = True
+                End If
                 ' Subtype k shows only marks of type Icon_type(k - 1); 0 shows all.
                 For i = 1 To m_max
                     If active_wp_subtype = 0 OrElse M_positions(i).type = Icon_type(active_wp_subtype - 1) Then

@@ -103,18 +103,18 @@ Public Class WaypointTests
                 form.MenuItem31.PerformClick()
                 form.MenuItem157.PerformClick()
                 ' "-0" keeps the southern sign. An empty name becomes Language(30) & " (n)", n counting
-                ' the marks in memory: the stored ones are read only when the file is written.
+                ' the marks in memory: the list has read the stored one.
                 Typing(form, {"-0", "30", "0"}, {"19", "3", "0"}, "105", "")
                 form.ComboBox4.SelectedIndex = 4
                 form.TextBox12.Text = "gate post"
                 Click(form.OK_Add)
                 Assert.True(form.ListView1.Visible)
-                Assert.Equal("Home|Waypoint (1)", Names(form.ListView1))
+                Assert.Equal("Home|Waypoint (2)", Names(form.ListView1))
 
                 form.ListView1.Items(1).Selected = True
                 form.MenuItem175.PerformClick()
                 Assert.Equal("-0 30 0", String.Join(" ", form.TextBox3.Text, form.TextBox4.Text, form.TextBox5.Text))
-                Assert.Equal("Waypoint (1)", form.TextBox2.Text)
+                Assert.Equal("Waypoint (2)", form.TextBox2.Text)
                 form.TextBox2.Text = "Gate"
                 Click(form.OK_Add)
                 Assert.Equal("Home|Gate", Names(form.ListView1))
@@ -322,6 +322,30 @@ Public Class WaypointTests
                 End Sub)
         Finally
             IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub After_a_restart_the_stored_waypoints_are_in_the_list_and_on_the_map()
+        WithMyPos(Gpx(Home, Hotel),
+            Sub(form)
+                form.MenuItem31.PerformClick()
+                Assert.Equal("Home|A very long waypoint name indeed", Names(form.ListView1))
+            End Sub)
+        ' A white 240 x 162 map over 19.0..19.1E, 47.52..47.48N: Home lies at (96, 90).
+        Dim map As String = TempFile(".png")
+        Using bmp As New Drawing.Bitmap(240, 162)
+            bmp.Save(map, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        File.WriteAllLines(Path.ChangeExtension(map, ".gmi"), {"0", "0", "240", "162", "19.0", "47.52", "19.1", "47.48", "240", "162"})
+        Try
+            WithMyPos(Gpx(Home),
+                Sub(form)
+                    Answering(Sub() form.MenuItem25.PerformClick(), map)
+                    Assert.Equal(Drawing.Color.Green.ToArgb(), CType(form.Map_Base.Image, Drawing.Bitmap).GetPixel(96, 90).ToArgb())
+                End Sub)
+        Finally
+            File.Delete(map) : File.Delete(Path.ChangeExtension(map, ".gmi"))
         End Try
     End Sub
 
