@@ -120,8 +120,8 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Redraws the coordinates on screen after Datum_f changed: the entry boxes are read as
-    ''' OK_Target_Click reads them and filled again in the new format, then the data screen and
-    ''' the map are redrawn.
+    ''' OK_Target_Click reads them and filled again in the new format, then the data screen, the
+    ''' open position screen (MenuItem67, the one that shows Cancel_View) and the map are redrawn.
     ''' </summary>
     Public Sub Refresh_date()
         If TextBox3.Visible Then
@@ -146,6 +146,7 @@ Partial Public Class Form1
             End Try
         End If
         Display_Data()
+        If Cancel_View.Visible Then MenuItem67_Click(Nothing, EventArgs.Empty)
         If Map_Base.Visible Then Display_Map()
     End Sub
 

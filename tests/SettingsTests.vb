@@ -122,7 +122,7 @@ Public Class SettingsTests
 #Region "Job 32: units, coordinate format, averaging"
 
     <Fact>
-    Public Sub Each_coordinate_format_rewrites_the_target_boxes_shown()
+    Public Sub Each_coordinate_format_rewrites_the_target_boxes_and_the_position_screen_shown()
         Using form As Form1 = Ui.Start()
             form.MenuItem36.PerformClick()
             form.TextBox3.Text = "47" : form.TextBox4.Text = "30" : form.TextBox5.Text = "36"
@@ -140,6 +140,13 @@ Public Class SettingsTests
             form.MenuItem48.PerformClick()
             Assert.Equal("47 30 36 -19 3 0", String.Join(" ", form.TextBox3.Text, form.TextBox4.Text, form.TextBox5.Text, form.TextBox8.Text, form.TextBox7.Text, form.TextBox6.Text))
             Assert.True(form.TextBox5.Visible)
+            ' The open position screen follows the format too.
+            Fix(form, "4730.600", "0")
+            form.MenuItem67.PerformClick()
+            form.MenuItem68.PerformClick()
+            Assert.Equal(Form1.Short_Format_Deg(47.51, 1, 0), form.Label5.Text)
+            form.MenuItem48.PerformClick()
+            Assert.Equal(Form1.Long_Format(47.51, 1, 0), form.Label5.Text)
         End Using
     End Sub
 
