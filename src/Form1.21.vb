@@ -305,11 +305,11 @@ Partial Public Class Form1
         If NMEA_active And nmea_replay_filename <> "" Then
             Dim chunk As String = ""
             If NMEA_logged_string.Length > 0 Then
-                ' Each tick feeds at most 600 characters, uppercased. The remainder starts at
-                ' index 599, so the last character of one chunk is also the first of the next.
+                ' Each tick feeds at most 600 characters, uppercased, after the unfinished
+                ' sentence the previous tick left in From_Last_Logged_Sentence.
                 If NMEA_logged_string.Length >= 600 Then
                     chunk = From_Last_Logged_Sentence & NMEA_logged_string.Substring(0, 600).ToUpper()
-                    NMEA_logged_string = NMEA_logged_string.Substring(599)
+                    NMEA_logged_string = NMEA_logged_string.Substring(600)
                 Else
                     chunk = From_Last_Logged_Sentence & NMEA_logged_string.Substring(0, NMEA_logged_string.Length).ToUpper()
                     NMEA_logged_string = ""
@@ -413,9 +413,9 @@ Partial Public Class Form1
                     Loop
                 End If
                 If chunk.LastIndexOf("$") > -1 Then
-                    From_Last_Sentence = chunk.Remove(0, chunk.LastIndexOf("$") - 1)
+                    From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$") - 1)
                 Else
-                    From_Last_Sentence = ""
+                    From_Last_Logged_Sentence = ""
                 End If
             End If
         End If
@@ -441,7 +441,7 @@ Partial Public Class Form1
         nmea_log_filename = ""
         nmea_replay_filename = ""
         NMEA_logged_string = ""
-        From_Last_Sentence = ""
+        From_Last_Logged_Sentence = ""
         Start_butt.Visible = True
         Stop_butt.Visible = False
         GPRMC_poi = -1

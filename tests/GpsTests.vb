@@ -374,7 +374,8 @@ Public Class GpsTests
     <Fact>
     Public Sub A_replayed_log_is_decoded_like_live_data_which_it_shuts_out_until_it_ends()
         Dim log As String = TempFile(".txt")
-        File.WriteAllText(log, Munich)
+        ' The first 600 characters a tick feeds end inside the GPRMC sentence.
+        File.WriteAllText(log, New String(" "c, 560) & Munich)
         Try
             Using form As Form1 = Ui.Start()
                 Dim shown As List(Of String) = Answering(Sub() form.MenuItem172.PerformClick(), log)
@@ -384,6 +385,8 @@ Public Class GpsTests
                 Receive(form, Fix("123520", "0000.000", "00000.000", "000.0", "0"))
                 Assert.Equal(-1, form.GPRMC_poi)
                 Tick(form, "Timer8")
+                Tick(form, "Timer8")
+                Assert.Equal("", form.From_Last_Sentence)
                 Tick(form, "Timer1")
                 Assert.Equal(48.1173, Form1.GPS_Lat, 6)
                 Assert.Equal(11.516667, Form1.GPS_Lon, 6)
