@@ -267,10 +267,9 @@ Public Class SettingsTests
                     If File.Exists(noted) AndAlso File.ReadAllText(noted) <> "" Then Exit For
                     Threading.Thread.Sleep(50)
                 Next
-                ' Mono splits the argument text as a shell does, so the "\" before help.htm is lost.
                 Dim opened As String = File.ReadAllText(noted).TrimEnd()
-                Assert.StartsWith(Form1.GetAppPath(), opened)
-                Assert.EndsWith("help.htm", opened)
+                Assert.Equal(Path.Combine(Form1.GetAppPath(), "help.htm"), opened)
+                Assert.True(File.Exists(opened))
             End Using
         Finally
             Environment.SetEnvironmentVariable("PATH", old_path)
