@@ -1271,34 +1271,7 @@ Partial Public Class Form1
         End If
 
         If f_Best_map Then
-            Map_fname = Available_maps_name(Best_map)
-            Try
-                Dim MapImageDetails As StreamReader
-                ' Everything from the first "." in Map_fname is replaced with ".gmi" to name the
-                ' calibration file.
-                MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
-                ' The file has ten lines: Set1_x, Set1_y, Set2_x, Set2_y, Set1_lon, Set1_lat,
-                ' Set2_lon, Set2_lat, width and height. Decimals are written with "." and swapped
-                ' for Decimal_digit, because CDbl parses by the current culture.
-                Set1_x = CInt(MapImageDetails.ReadLine)
-                Set1_y = CInt(MapImageDetails.ReadLine)
-                Set2_x = CInt(MapImageDetails.ReadLine)
-                Set2_y = CInt(MapImageDetails.ReadLine)
-                Set1_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-                Set1_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-                Set2_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-                Set2_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-                Map_width = CInt(MapImageDetails.ReadLine)
-                Map_height = CInt(MapImageDetails.ReadLine)
-                MapImageDetails.Close()
-                ' A scale above 8 is reset to 1 for the new map.
-                If Map_scale > 8 Then Map_scale = 1
-                Map_settings()
-            Catch
-            End Try
-
-            ShowMyMap()
-
+            Load_available_map(Best_map)
         End If
 
         'TerraServer image call 
@@ -1469,6 +1442,40 @@ Partial Public Class Form1
         ' Runs after every path, including after a map change or download.
         Direction_indication()
 
+    End Sub
+
+    ''' <summary>
+    ''' Opens map map_index of Available_maps_* with its calibration (Display_Map's Best_map, the
+    ''' tap menu's Map_label4).
+    ''' </summary>
+    Public Sub Load_available_map(ByVal map_index As Integer)
+        Map_fname = Available_maps_name(map_index)
+        Try
+            Dim MapImageDetails As StreamReader
+            ' Everything from the first "." in Map_fname is replaced with ".gmi" to name the
+            ' calibration file.
+            MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+            ' The file has ten lines: Set1_x, Set1_y, Set2_x, Set2_y, Set1_lon, Set1_lat,
+            ' Set2_lon, Set2_lat, width and height. Decimals are written with "." and swapped
+            ' for Decimal_digit, because CDbl parses by the current culture.
+            Set1_x = CInt(MapImageDetails.ReadLine)
+            Set1_y = CInt(MapImageDetails.ReadLine)
+            Set2_x = CInt(MapImageDetails.ReadLine)
+            Set2_y = CInt(MapImageDetails.ReadLine)
+            Set1_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set1_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set2_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Set2_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
+            Map_width = CInt(MapImageDetails.ReadLine)
+            Map_height = CInt(MapImageDetails.ReadLine)
+            MapImageDetails.Close()
+            ' A scale above 8 is reset to 1 for the new map.
+            If Map_scale > 8 Then Map_scale = 1
+            Map_settings()
+        Catch
+        End Try
+
+        ShowMyMap()
     End Sub
 
 End Class

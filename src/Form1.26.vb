@@ -407,29 +407,10 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Loads the other map the tap menu offers for the tapped place, as Display_Map loads Best_map,
-    ''' and centres it on that place.
+    ''' Loads the other map the tap menu offers for the tapped place and centres it on that place.
     ''' </summary>
     Private Sub Map_label4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Map_label4.Click
-        Map_fname = Available_maps_name(Man_load_map)
-        Try
-            Dim MapImageDetails As New System.IO.StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
-            Set1_x = CInt(MapImageDetails.ReadLine)
-            Set1_y = CInt(MapImageDetails.ReadLine)
-            Set2_x = CInt(MapImageDetails.ReadLine)
-            Set2_y = CInt(MapImageDetails.ReadLine)
-            Set1_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-            Set1_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-            Set2_lon = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-            Set2_lat = CDbl(Replace(MapImageDetails.ReadLine, ".", Decimal_digit))
-            Map_width = CInt(MapImageDetails.ReadLine)
-            Map_height = CInt(MapImageDetails.ReadLine)
-            MapImageDetails.Close()
-            If Map_scale > 8 Then Map_scale = 1
-            Map_settings()
-        Catch
-        End Try
-        ShowMyMap()
+        Load_available_map(Man_load_map)
         cx = Map_Base.Size.Width / 2 - (Map_target_lon - Map_lon_ref) * Pix_x_2_Lon
         cy = Map_Base.Size.Height / 2 - (Map_lat_ref - Map_target_lat) * Pix_y_2_Lat
         Display_Map()
