@@ -136,7 +136,7 @@ Public Class WaypointTests
     Public Sub Job6_a_waypoint_added_at_a_tapped_map_point_takes_its_coordinates()
         WithMyPos(Nothing,
             Sub(form)
-                form.Blank_map = 1
+                form.MenuItem111.PerformClick()
                 form.MenuItem61.PerformClick()
                 Dim cx As Long = form.cx, cy As Long = form.cy
                 Tap(form, 10, 20)
@@ -177,8 +177,7 @@ Public Class WaypointTests
     Public Sub Job8_locate_from_the_map_centres_the_map_on_the_chosen_point()
         WithMyPos(Gpx(Home, Hotel),
             Sub(form)
-                LoadGeocaches(form, ".gpx", Gpx(Cache))
-                form.Blank_map = 1
+                form.MenuItem111.PerformClick()
                 form.MenuItem61.PerformClick()
                 Tap(form, 100, 50)
                 form.MenuItem97.PerformClick()
@@ -258,7 +257,6 @@ Public Class WaypointTests
     Public Sub The_type_filter_shows_only_the_waypoints_of_that_type()
         WithMyPos(Gpx(Home, Hotel),
             Sub(form)
-                LoadGeocaches(form, ".gpx", Gpx(Cache))
                 form.MenuItem31.PerformClick()
                 ' Item 0 is "All", then the types of wp_types.txt (defaults: ... Home, Hotel).
                 form.ComboBox3.SelectedIndex = 6
@@ -275,7 +273,6 @@ Public Class WaypointTests
         Try
             WithMyPos(Gpx(Home, Hotel),
                 Sub(form)
-                    LoadGeocaches(form, ".gpx", Gpx(Cache))
                     form.MenuItem31.PerformClick()
                     Entering("LONG", Sub() Click(form.Find_butt))
                     Assert.Equal({1}, form.ListView1.SelectedIndices.Cast(Of Integer)().ToArray())
