@@ -103,10 +103,11 @@ Partial Public Class Form1
                 cy = cy + e.Y - oldY
                 If Blank_map = 0 And is_map_perspective = 0 Then
 
-                    ' The old offscreen bitmap is released before a new copy of the shown image
-                    ' replaces it.
-                    If Not map_offscreen Is Nothing Then map_offscreen.Dispose()
+                    ' The shown image, often map_offscreen itself, is copied first; the old
+                    ' offscreen bitmap is released after the copy replaces it.
+                    Dim old_offscreen As Bitmap = map_offscreen
                     map_offscreen = New Bitmap(Map_Base.Image)
+                    If Not old_offscreen Is Nothing Then old_offscreen.Dispose()
                     device = Graphics.FromImage(map_offscreen)
                     Dim whi_pen = New Pen(Color.White)
                     Dim bla_pen = New Pen(Color.Black)
