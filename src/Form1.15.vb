@@ -35,7 +35,9 @@ Partial Public Class Form1
                 ' total; a move of 3 px across and 4 px down adds 5 / 1.23 ≈ 4.07 to Dist_pix.
                 Dist_temp = Math.Sqrt(cur_x * cur_x + cur_y * cur_y) / 1.23
                 Dist_pix = Dist_pix + Dist_temp
-                device.DrawLine(New Pen(Color.DarkBlue), oldX, oldY, xi, yi)
+                Dim line_pen As Pen = New Pen(Color.DarkBlue)
+                device.DrawLine(line_pen, oldX, oldY, xi, yi)
+                line_pen.Dispose()
 
                 thick_pen = New Pen(Color.Black)
                 lin_brush = New SolidBrush(Color.White)
@@ -83,10 +85,12 @@ Partial Public Class Form1
                     End If
                 End If
                 Map_Base.Image = CType(map_offscreen, Bitmap)
+                thick_pen.Dispose() : lin_brush.Dispose() : fnt.Dispose() : Brush.Dispose()
                 ' The next segment starts where this one ended; this only happens while capturing.
                 oldX = xi
                 oldY = yi
             End If
+            device.Dispose()
         End If
 
         ' Panning while dragging happens only with fine scroll on, a non-blank map and no auto
@@ -136,8 +140,9 @@ Partial Public Class Form1
                     Next
 
 
+                    Dim img_attr As New ImageAttributes
                     device.DrawImage(MyMap, region, _
-                                        0, 0, MyMap.Width, MyMap.Height, GraphicsUnit.Pixel, New ImageAttributes)
+                                        0, 0, MyMap.Width, MyMap.Height, GraphicsUnit.Pixel, img_attr)
                     ' The crosshair is left out while the view is centred on an active GPS fix
                     ' without direction display.
                     If is_map_perspective = 0 And Not (GPS_Centered = 1 And Show_direction = 0 And GPS_Fix <> Language(89) And GPS_Active) Then
@@ -157,6 +162,7 @@ Partial Public Class Form1
 
                     device.DrawRectangle(bla_pen, 0, 0, Map_Base.Size.Width - 1, Map_Base.Size.Height - 1)
                     Map_Base.Image = CType(map_offscreen, Bitmap)
+                    device.Dispose() : whi_pen.Dispose() : bla_pen.Dispose() : bla_pen_wide.Dispose() : img_attr.Dispose()
                 End If
                 ' The anchor only moves when the pan is accepted. After a refused move, the next
                 ' delta is still measured from the last accepted point.
@@ -234,11 +240,13 @@ Partial Public Class Form1
 
             ' Three centred circles (8, 4 and 2 px) make a blue ring with a white gap and a blue
             ' dot at the drag end.
-            g_sub.FillEllipse(New SolidBrush(Color.Blue), x - 4, y - 4, 8, 8)
-            g_sub.FillEllipse(New SolidBrush(Color.White), x - 2, y - 2, 4, 4)
-            g_sub.FillEllipse(New SolidBrush(Color.Blue), x - 1, y - 1, 2, 2)
+            Dim blue_brush As New SolidBrush(Color.Blue)
+            g_sub.FillEllipse(blue_brush, x - 4, y - 4, 8, 8)
+            g_sub.FillEllipse(lin_brush, x - 2, y - 2, 4, 4)
+            g_sub.FillEllipse(blue_brush, x - 1, y - 1, 2, 2)
 
             Map_Base.Image = CType(map_offscreen, Bitmap)
+            g_sub.Dispose() : thick_pen.Dispose() : lin_brush.Dispose() : fnt.Dispose() : Brush.Dispose() : blue_brush.Dispose()
             ' One measurement per menu choice: the mode goes back to 1 and MenuItem98 must set 2
             ' again.
             Map_tap_mode = 1

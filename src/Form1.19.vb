@@ -172,18 +172,20 @@ Partial Public Class Form1
             ' Multiples of 90 are red and start at radius 65, multiples of 30 start at 70, and the
             ' rest start at 78. All of them end at 93. Screen y grows downward, hence the centre
             ' minus cos.
+            Dim red_pen As New Pen(Color.Red), tick_pen As New Pen(Color.Black)
             For I = 0 To 350 Step 10
                 rad = ToRadians(I - base)
                 If I Mod 30 = 0 Then
                     If I Mod 90 = 0 Then
-                        g.DrawLine(New Pen(Color.Red), CInt(Math.Sin(rad) * 65 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 65 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
+                        g.DrawLine(red_pen, CInt(Math.Sin(rad) * 65 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 65 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
                     Else
-                        g.DrawLine(New Pen(Color.Black), CInt(Math.Sin(rad) * 70 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 70 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
+                        g.DrawLine(tick_pen, CInt(Math.Sin(rad) * 70 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 70 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
                     End If
                 Else
-                    g.DrawLine(New Pen(Color.Black), CInt(Math.Sin(rad) * 78 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 78 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
+                    g.DrawLine(tick_pen, CInt(Math.Sin(rad) * 78 * is_PDA_VGA + 120 * is_PDA_VGA), CInt(130 * is_PDA_VGA - (Cos(rad) * 78 * is_PDA_VGA)), CInt((Math.Sin(rad) * 93 * is_PDA_VGA) + 120 * is_PDA_VGA), CInt((130 * is_PDA_VGA - (Cos(rad) * 93 * is_PDA_VGA))))
                 End If
             Next
+            red_pen.Dispose() : tick_pen.Dispose()
 
             ' draw the car north
             x = CInt((Math.Sin(ToRadians(-1 * base)) * 55 * is_PDA_VGA) + 120 * is_PDA_VGA)
@@ -244,6 +246,7 @@ Partial Public Class Form1
             End If
         Catch ex As Exception
         Finally
+            g.Dispose() : l_font1.Dispose() : l_font2.Dispose() : l_font3.Dispose()
             Compass_big.Image = bitmap_offscreen_target
         End Try
 
