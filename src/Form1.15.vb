@@ -412,6 +412,21 @@ Partial Public Class Form1
             TextBox12.Visible = True
             TextBox2.Visible = True
             TextBox12.Text = retrieve_desc
+            ' Position and track records have no type or description: Label25/Label27 name their
+            ' speed and heading or time, shown in Label26/Label28 in place of the boxes, as the
+            ' list's detail screen shows them.
+            If active_wp_type = 2 Or active_wp_type = 3 Then
+                If Unit = 0 Then
+                    Label26.Text = Round(tempstr, 2).ToString & " km/h"
+                ElseIf Unit = 1 Then
+                    Label26.Text = Round(tempstr / 1.6, 2).ToString & " mph"
+                Else
+                    Label26.Text = Round(tempstr / 1.852, 2).ToString & " knot"
+                End If
+                If active_wp_type = 2 Then Label28.Text = Round(speed_send, 2).ToString & "°" Else Label28.Text = cdate2
+                ComboBox4.Visible = False : TextBox12.Visible = False
+                Label26.Visible = True : Label28.Visible = True
+            End If
             TextBox9.Visible = True
             OK_Add.Visible = True
             Cancel.Visible = True

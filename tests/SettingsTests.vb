@@ -114,6 +114,15 @@ Public Class SettingsTests
             Assert.Equal("120 m", form.Label7.Text)
             Assert.Equal((18.52).ToString() & " km/h", form.Label26.Text)
             Assert.Equal("90°", form.Label28.Text)
+            ' Edit on a partner shows the speed and heading that Label25 and Label27 then name.
+            Click(form.Pos_view_back)
+            partners(1).speed = 37.04 : partners(1).heading = 180
+            form.ListView1.Items(0).Selected = True
+            Invoke(form, "Modify_butt_Click", Nothing, EventArgs.Empty)
+            Assert.Equal({Form1.Language(168) & ":", Form1.Language(166) & ":"}, {form.Label25.Text, form.Label27.Text})
+            Assert.Equal({True, True, False}, {form.Label26.Visible, form.Label28.Visible, form.ComboBox4.Visible})
+            Assert.Equal((37.04).ToString() & " km/h", form.Label26.Text)
+            Assert.Equal("180°", form.Label28.Text)
         End Using
     End Sub
 
