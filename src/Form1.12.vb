@@ -386,9 +386,11 @@ Partial Public Class Form1
             item_selected = -1
             ' These combo indices match active_wp_type: 0 marks, 3 tracks, 4 routes.
             If ComboBox2.SelectedIndex = 0 Then
-                For Each item_selected In selected_items
+                ' The rows, and so the selected ones, hold their indexes in rising order; going from
+                ' the last selected one down, each shift moves no entry that is still to be deleted.
+                For item_selected = selected_items.Count - 1 To 0 Step -1
                     ' Column 0 of each row holds the entry's index in its data array.
-                    descindex_selected = CInt(ListView1.Items(item_selected).SubItems(0).Text)
+                    descindex_selected = CInt(ListView1.Items(selected_items(item_selected)).SubItems(0).Text)
                     'remove in master data structure
                     For m = descindex_selected To m_max - 1
                         ' Later entries shift down one place, overwriting the deleted one. The old
@@ -401,8 +403,8 @@ Partial Public Class Form1
                 Write_wp_to_gpx("", 1)
             End If
             If ComboBox2.SelectedIndex = 3 Then
-                For Each item_selected In selected_items
-                    descindex_selected = CInt(ListView1.Items(item_selected).SubItems(0).Text)
+                For item_selected = selected_items.Count - 1 To 0 Step -1
+                    descindex_selected = CInt(ListView1.Items(selected_items(item_selected)).SubItems(0).Text)
                     'remove in master data structure
                     For j = descindex_selected To t_max - 1
                         T_positions(j) = T_positions(j + 1)
@@ -411,8 +413,8 @@ Partial Public Class Form1
                 Next
             End If
             If ComboBox2.SelectedIndex = 4 Then
-                For Each item_selected In selected_items
-                    descindex_selected = CInt(ListView1.Items(item_selected).SubItems(0).Text)
+                For item_selected = selected_items.Count - 1 To 0 Step -1
+                    descindex_selected = CInt(ListView1.Items(selected_items(item_selected)).SubItems(0).Text)
                     'remove in master data structure
                     For k = descindex_selected To r_max - 1
                         R_positions(k) = R_positions(k + 1)

@@ -130,6 +130,18 @@ Public Class WaypointTests
                 Assert.Equal(19.05, mark.lon, 6)
                 Assert.Equal(105.0, mark.alt, 6)
             End Sub)
+
+        ' Two marks deleted at once (the list is made single-select; the handler takes several).
+        WithMyPos(Gpx(Home, Hotel, Cache),
+            Sub(form)
+                form.MenuItem31.PerformClick()
+                form.ListView1.MultiSelect = True
+                form.ListView1.Items(0).Selected = True
+                form.ListView1.Items(1).Selected = True
+                Answering(Sub() form.MenuItem176.PerformClick())
+                Assert.Equal("GC1A2B3", Names(form.ListView1))
+                Assert.Equal("GC1A2B3", Stored().Single().name)
+            End Sub)
     End Sub
 
     <Fact>
