@@ -39,10 +39,11 @@ Partial Public Class Form1
             Fsr = New StreamReader(Geocaching_fname, System.Text.Encoding.UTF8)
             Dim ReadData As String = Fsr.ReadToEnd
             Fsr.Close()
-            ' Everything up to and including the first ">" is dropped and a fixed UTF-8
-            ' declaration is put in front, so the parser never sees the file's own declaration. If
-            ' the text holds no ">", IndexOf gives -1 and Substring(0) keeps the whole text.
-            ReadData = "<?xml version=""1.0"" encoding=""utf-8""?>" & ReadData.Substring(ReadData.IndexOf(">") + 1)
+            ' When the text starts with a declaration, everything up to and including its ">" is
+            ' dropped; a fixed UTF-8 declaration is put in front, so the parser never sees the
+            ' file's own one. A file that starts with its root element is kept whole. If the text
+            ' holds no ">", IndexOf gives -1 and Substring(0) keeps the whole text.
+            ReadData = "<?xml version=""1.0"" encoding=""utf-8""?>" & ReadData.Substring(If(ReadData.TrimStart.StartsWith("<?xml"), ReadData.IndexOf(">") + 1, 0))
             myXmlReader = New XmlTextReader(ReadData, XmlNodeType.Document, New XmlParserContext(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, System.Xml.XmlSpace.Default, System.Text.Encoding.UTF8))
             ' With no resolver, external DTDs or entities named in the file are not fetched.
             myXmlReader.XmlResolver = Nothing
@@ -244,9 +245,9 @@ Partial Public Class Form1
             Fsr = New StreamReader(fullpath, System.Text.Encoding.UTF8)
             Dim ReadData As String = Fsr.ReadToEnd
             Fsr.Close()
-            ' As in the other parsers, the text up to the first ">" is replaced by a fixed
-            ' declaration. The StreamReader has already decoded the file as UTF-8.
-            ReadData = "<?xml version=""1.0"" encoding=""utf-7""?>" & ReadData.Substring(ReadData.IndexOf(">") + 1)
+            ' As in the other parsers, a declaration at the start (the text up to the first ">") is
+            ' replaced by a fixed one. The StreamReader has already decoded the file as UTF-8.
+            ReadData = "<?xml version=""1.0"" encoding=""utf-7""?>" & ReadData.Substring(If(ReadData.TrimStart.StartsWith("<?xml"), ReadData.IndexOf(">") + 1, 0))
             myXmlReader = New XmlTextReader(ReadData, XmlNodeType.Document, New XmlParserContext(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, System.Xml.XmlSpace.Default, System.Text.Encoding.UTF7))
             myXmlReader.XmlResolver = Nothing
 
@@ -430,9 +431,10 @@ Partial Public Class Form1
             Fsr = New StreamReader(fullpath, System.Text.Encoding.UTF8)
             Dim ReadData As String = Fsr.ReadToEnd
             Fsr.Close()
-            ' The text up to the first ">" is replaced by a fixed UTF-8 declaration. If there is
-            ' no ">", the whole text is kept.
-            ReadData = "<?xml version=""1.0"" encoding=""utf-8""?>" & ReadData.Substring(ReadData.IndexOf(">") + 1)
+            ' A declaration at the start (the text up to the first ">") is replaced by a fixed
+            ' UTF-8 one, which is put in front of a file without one. If there is no ">", the
+            ' whole text is kept.
+            ReadData = "<?xml version=""1.0"" encoding=""utf-8""?>" & ReadData.Substring(If(ReadData.TrimStart.StartsWith("<?xml"), ReadData.IndexOf(">") + 1, 0))
             myXmlReader = New XmlTextReader(ReadData, XmlNodeType.Document, New XmlParserContext(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, System.Xml.XmlSpace.Default, System.Text.Encoding.UTF8))
             myXmlReader.XmlResolver = Nothing
 

@@ -39,10 +39,11 @@ Partial Public Class Form1
             strmReader = New StreamReader(File_in_uso, System.Text.Encoding.UTF8)
             content = strmReader.ReadToEnd()
             strmReader.Close()
-            ' Drops everything up to and including the first ">" and puts a UTF-8 declaration in
-            ' its place, matching how the text was decoded above. With no ">" at all, IndexOf
-            ' gives -1 and the whole text is kept.
-            content = "<?xml version=""1.0"" encoding=""utf-8""?>" + content.Substring(content.IndexOf(">") + 1)
+            ' Drops a declaration at the start, up to and including the first ">", and puts a
+            ' UTF-8 declaration in its place (or in front of a file without one), matching how the
+            ' text was decoded above. With no ">" at all, IndexOf gives -1 and the whole text is
+            ' kept.
+            content = "<?xml version=""1.0"" encoding=""utf-8""?>" + content.Substring(If(content.TrimStart.StartsWith("<?xml"), content.IndexOf(">") + 1, 0))
             xmlFile = New XmlTextReader(content, XmlNodeType.Document, New XmlParserContext(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, XmlSpace.Default, System.Text.Encoding.UTF8))
             ' No external DTD or entity is fetched while parsing.
             xmlFile.XmlResolver = Nothing
@@ -168,7 +169,7 @@ Partial Public Class Form1
             strmReader = New StreamReader(File_in_uso, System.Text.Encoding.UTF8)
             content = strmReader.ReadToEnd()
             strmReader.Close()
-            content = "<?xml version=""1.0"" encoding=""utf-8""?>" + content.Substring(content.IndexOf(">") + 1)
+            content = "<?xml version=""1.0"" encoding=""utf-8""?>" + content.Substring(If(content.TrimStart.StartsWith("<?xml"), content.IndexOf(">") + 1, 0))
             xmlFile = New XmlTextReader(content, XmlNodeType.Document, New XmlParserContext(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, XmlSpace.Default, System.Text.Encoding.UTF8))
             xmlFile.XmlResolver = Nothing
             '--------------------------------

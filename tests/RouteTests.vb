@@ -172,6 +172,14 @@ Public Class RouteTests
                 Assert.Equal(110.0, r(2).alt)
                 Assert.Equal(1152805115L, r(2).rec_date)
 
+                ' A file that starts with its root element, with no declaration, is read whole.
+                File.WriteAllText(gpx, "<gpx version=""1.1""><metadata><name>Walk</name></metadata><rte><rtept lat=""47.5"" lon=""19.04"" />" &
+                    "<rtept lat=""47.51"" lon=""19.06"" /></rte></gpx>")
+                Answering(Sub() form.MenuItem145.PerformClick(), gpx)
+                Assert.Equal(2, form.r_max)
+                r = Field(form, "R_positions")
+                Assert.Equal({47.5, 19.06}, {r(1).lat, r(2).lon})
+
                 ' Both header lines of the program's own track file are skipped.
                 Answering(Sub() form.MenuItem161.PerformClick(), trk)
                 r = Field(form, "R_positions")

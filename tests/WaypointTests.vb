@@ -216,6 +216,10 @@ Public Class WaypointTests
                 LoadGeocaches(form, ".LOC", "<?xml version=""1.0""?><loc><waypoint><name id=""GC9Z"">Old Mill</name><coord lat=""47.6"" lon=""19.1""/><type>Geocache</type></waypoint></loc>")
                 Assert.Equal("GC9Z", Names(form.ListView1))
                 Assert.Equal(1, form.m_max)
+
+                ' A file that starts with its root element, with no declaration, is read whole.
+                LoadGeocaches(form, ".gpx", "<gpx version=""1.1"">" & Cache & Hotel & "</gpx>")
+                Assert.Equal("GC1A2B3|A very long waypoint name indeed", Names(form.ListView1))
             End Sub)
     End Sub
 
@@ -233,6 +237,11 @@ Public Class WaypointTests
                     Assert.Equal("Hotel", marks(1).type)
                     Assert.Equal(-33.25, marks(2).lat, 6)
                     Assert.Equal(1152805115L, marks(2).rec_date)
+
+                    ' Also from a file that starts with its root element, with no declaration.
+                    IO.File.WriteAllText(file, "<gpx version=""1.1"">" & Cache & Home & "</gpx>")
+                    Answering(Sub() form.MenuItem151.PerformClick(), file)
+                    Assert.Equal("GC1A2B3|Home", String.Join("|", Stored().Skip(3).Select(Function(m) m.name)))
                 End Sub)
         Finally
             IO.File.Delete(file)
