@@ -282,7 +282,7 @@ Partial Public Class Form1
     Private Sub MenuItem78_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem78.Click
         Dim converted_lines() As String
         Dim cont_inoutstr As String
-        Dim readpos_fromtst As StreamReader
+        Dim readpos_fromtst As StreamReader = Nothing
         Dim flag As MsgBoxResult
         If OpenFileDialog3.ShowDialog() = DialogResult.OK Then
             flag = MsgBox(Language(114), vbYesNo + vbQuestion, Language(115))
@@ -301,7 +301,7 @@ Partial Public Class Form1
                         ' is skipped too, and "Auto" in it marks the track as automatically
                         ' logged.
                         cont_inoutstr = readpos_fromtst.ReadLine() 'skips header
-                        ' An empty file gives Nothing here. The exception is swallowed below,
+                        ' An empty file gives Nothing here. The exception is shown below,
                         ' leaving t_max at 0.
                         If cont_inoutstr.IndexOf("GPS") > -1 Then
                             If cont_inoutstr.IndexOf("Auto") > -1 Then track_loaded_as_auto = True
@@ -340,6 +340,8 @@ Partial Public Class Form1
                             ListView1.Visible = vis
                         End If
                     Catch f As Exception
+                        If Not readpos_fromtst Is Nothing Then readpos_fromtst.Close()
+                        MsgBox(f.Message)
                     End Try
                 End If
                 If OpenFileDialog3.FileName.ToLower.EndsWith("gpx") Then
