@@ -394,6 +394,7 @@ Partial Public Class Form1
             End If
         Catch ex As Exception
             ' An error occured
+            MsgBox(ex.Message)
         Finally
             If Not (myXmlReader Is Nothing) Then
                 myXmlReader.Close()

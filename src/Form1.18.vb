@@ -137,6 +137,7 @@ Partial Public Class Form1
                 End While
             End If
         Catch e As Exception
+            MsgBox(e.Message)
         Finally
             If xmlFile IsNot Nothing Then
                 xmlFile.Close()
@@ -315,6 +316,7 @@ Partial Public Class Form1
 
             End If
         Catch e As Exception
+            MsgBox(e.Message)
         Finally
             If xmlFile IsNot Nothing Then
                 xmlFile.Close()
