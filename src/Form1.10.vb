@@ -1291,7 +1291,7 @@ Partial Public Class Form1
                 ' current scale. The bounding box is a square of that size in degrees, centred on
                 ' the position. For example, width 240 with Pix_x_2_Lon 10000 gives 0.024.
                 angularDistance = timage_width / Pix_x_2_Lon
-                address_text = "http://www.terraserver-usa.com/ogcmap.ashx?version=1.1.1&request=GetMap&Layers=" & Terra_map_type_String & "&Styles=Geo Grid White&SRS=EPSG:4326&BBOX=" & (long_up - 0.5 * angularDistance).ToString & "," & (lat_up - 0.5 * angularDistance).ToString & "," & (long_up + 0.5 * angularDistance).ToString & "," & (lat_up + 0.5 * angularDistance).ToString & "&width=" & timage_width.ToString & "&height=" & timage_height.ToString & "&format=image/jpeg&Exceptions=se_xml"
+                address_text = "http://www.terraserver-usa.com/ogcmap.ashx?version=1.1.1&request=GetMap&Layers=" & Terra_map_type_String & "&Styles=Geo Grid White&SRS=EPSG:4326&BBOX=" & (long_up - 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (lat_up - 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (long_up + 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (lat_up + 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "&width=" & timage_width.ToString & "&height=" & timage_height.ToString & "&format=image/jpeg&Exceptions=se_xml"
                 Try
                     Dim request As HttpWebRequest = WebRequest.Create(address_text)
                     ' The request runs synchronously inside the drawing call, so the screen can

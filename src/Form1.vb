@@ -441,6 +441,7 @@ Partial Public Class Form1
 
                         Map_width = 700
                         Map_height = 700
+                        Map_scale = 1
                         Terra_Map_settings()
                         If Map_Base.Visible Then ShowMyMap()
                     Catch ex As Exception

@@ -405,7 +405,29 @@ Public Class MapTests
                 Assert.Equal({49.5, 16.5}, {form.Map_lat_ref, form.Map_lon_ref})
                 Assert.Equal({44.5, 21.5}, {Math.Round(form.Map_lat_ref - 713 / form.Pix_y_2_Lat, 6), Math.Round(form.Map_lon_ref + 500 / form.Pix_x_2_Lon, 6)})
                 Assert.True(form.Map_Base.Visible)
+                ' Browsed by hand (not following the GPS) and zoomed in to 4 times (400 px per degree),
+                ' the third source gives 700 x 700 px over 1.75 times its +-0.009748 E by +-0.00674 N,
+                ' drawn at scale 1.
+                form.MenuItem59.PerformClick()
+                form.World_map_coverage = 2
+                Click(form.Map_Zoom_in)
+                Click(form.Map_Zoom_in)
+                Assert.Equal(New Size(700, 700), form.MyMap.Size)
+                Assert.Equal({1.0, 1.75, 1.75}, {form.Map_scale, Math.Round(350 / form.Pix_x_2_Lon / 0.009748, 6), Math.Round(350 / form.Pix_y_2_Lat / 0.00674, 6)})
             End Sub)
+        ' With a decimal comma in the culture the query still writes its numbers with ".".
+        Dim culture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            WithMapServer(
+                Sub(form)
+                    Fix(form, 47, 19)
+                    Assert.Equal(New Size(500, 713), form.MyMap.Size)
+                    Assert.Equal({49.5, 16.5}, {form.Map_lat_ref, form.Map_lon_ref})
+                End Sub)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
