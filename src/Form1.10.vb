@@ -1450,11 +1450,11 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub Load_available_map(ByVal map_index As Integer)
         Map_fname = Available_maps_name(map_index)
+        Dim MapImageDetails As StreamReader = Nothing
         Try
-            Dim MapImageDetails As StreamReader
-            ' Everything from the first "." in Map_fname is replaced with ".gmi" to name the
+            ' Everything from the last "." in Map_fname is replaced with ".gmi" to name the
             ' calibration file.
-            MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+            MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
             ' The file has ten lines: Set1_x, Set1_y, Set2_x, Set2_y, Set1_lon, Set1_lat,
             ' Set2_lon, Set2_lat, width and height. Decimals are written with "." and swapped
             ' for Decimal_digit, because CDbl parses by the current culture.
@@ -1473,6 +1473,7 @@ Partial Public Class Form1
             If Map_scale > 8 Then Map_scale = 1
             Map_settings()
         Catch
+            If Not MapImageDetails Is Nothing Then MapImageDetails.Close()
         End Try
 
         ShowMyMap()

@@ -283,11 +283,12 @@ Partial Public Class Form1
         ' Switches only within a factor of 2 in scale, unless zooming in was refused.
         If Map_calibrated And Backup_map_availability And Auto_select = 1 And (Math.Abs(Available_maps_scale(Available_maps_list_index) / Pix_x_2_Lon) < 2 Or Actual_scale_mode_query_zoomin) And Terra_image_mode = 0 Then
             Map_fname = Available_maps_name(Available_maps_list_index)
+            Dim myFile_gmi As StreamReader = Nothing
             Try
                 ' The calibration file has the map's name with the extension replaced by .gmi. The
-                ' name is cut at the first '.' in the full path. The lines are x1, y1, x2, y2,
+                ' name is cut at the last '.' in the full path. The lines are x1, y1, x2, y2,
                 ' lon1, lat1, lon2, lat2, width and height.
-                Dim myFile_gmi As New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+                myFile_gmi = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                 Set1_x = myFile_gmi.ReadLine
                 Set1_y = myFile_gmi.ReadLine
                 Set2_x = myFile_gmi.ReadLine
@@ -305,6 +306,7 @@ Partial Public Class Form1
                 ' If reading fails, Map_fname has already changed and ShowMyMap still runs.
                 Map_settings()
             Catch
+                If Not myFile_gmi Is Nothing Then myFile_gmi.Close()
             End Try
             ShowMyMap()
             ' Recentres the new map on the same coordinate.

@@ -280,7 +280,7 @@ Public Class MapTests
 
     <Fact>
     Public Sub Job23_the_map_of_the_chosen_folder_is_loaded_when_the_position_moves_onto_it()
-        Dim folder As String = TempFile("")
+        Dim folder As String = TempFile(".maps") ' a dot in the folder name
         Try
             WithMap(
                 Sub(form, map)
