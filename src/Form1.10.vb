@@ -324,7 +324,7 @@ Partial Public Class Form1
             g.DrawImage(MyMap, trackdest, 0, 0, MyMap.Width, MyMap.Height, GraphicsUnit.Pixel, New ImageAttributes)
 
             If Auto_select = 1 And Map_calibrated = True And is_map_perspective = 0 And Blank_map = 0 Then
-                For i = 1 To Available_maps_num - 1
+                For i = 0 To Available_maps_num - 1
                     minx = (Available_maps_lon_min(i) - Map_lon_ref) * Pix_x_2_Lon + CX
                     miny = (Map_lat_ref - Available_maps_lat_max(i)) * Pix_y_2_Lat + CY
                     maxx = (Available_maps_lon_max(i) - Map_lon_ref) * Pix_x_2_Lon + CX
@@ -812,7 +812,7 @@ Partial Public Class Form1
 
                 activeitem = -1
 
-                ' Same selection rule as at 161. Types 0 to 3 pick the array whose entry is
+                ' Same selection rule as at 161. Types 0 to 4 pick the array whose entry is
                 ' ringed.
                 For Each activeitem In ListView1.SelectedIndices
                 Next
@@ -835,6 +835,11 @@ Partial Public Class Form1
                 If active_wp_type = 3 And Not (activeitem = -1) Then
                     Map_indicator_X_long = (T_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lon - Map_lon_ref) * Pix_x_2_Lon + CX
                     Map_indicator_Y_long = (Map_lat_ref - T_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lat) * Pix_y_2_Lat + CY
+                End If
+
+                If active_wp_type = 4 And Not (activeitem = -1) Then
+                    Map_indicator_X_long = (R_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lon - Map_lon_ref) * Pix_x_2_Lon + CX
+                    Map_indicator_Y_long = (Map_lat_ref - R_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lat) * Pix_y_2_Lat + CY
                 End If
 
                 If Map_rotate_angle > 0 Then
@@ -1265,6 +1270,7 @@ Partial Public Class Form1
             End If
 
             g.DrawRectangle(myoutpen, 0, 0, Map_Base.Size.Width - 1, Map_Base.Size.Height - 1)
+            g.Dispose()
             ' The finished bitmap is shown only after all drawing is complete, so a half-drawn
             ' frame never appears.
             Map_Base.Image = map_offscreen
