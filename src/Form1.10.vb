@@ -324,7 +324,7 @@ Partial Public Class Form1
             g.DrawImage(MyMap, trackdest, 0, 0, MyMap.Width, MyMap.Height, GraphicsUnit.Pixel, New ImageAttributes)
 
             If Auto_select = 1 And Map_calibrated = True And is_map_perspective = 0 And Blank_map = 0 Then
-                For i = 1 To Available_maps_num - 1
+                For i = 0 To Available_maps_num - 1
                     minx = (Available_maps_lon_min(i) - Map_lon_ref) * Pix_x_2_Lon + CX
                     miny = (Map_lat_ref - Available_maps_lat_max(i)) * Pix_y_2_Lat + CY
                     maxx = (Available_maps_lon_max(i) - Map_lon_ref) * Pix_x_2_Lon + CX
@@ -812,7 +812,7 @@ Partial Public Class Form1
 
                 activeitem = -1
 
-                ' Same selection rule as at 161. Types 0 to 3 pick the array whose entry is
+                ' Same selection rule as at 161. Types 0 to 4 pick the array whose entry is
                 ' ringed.
                 For Each activeitem In ListView1.SelectedIndices
                 Next
@@ -835,6 +835,11 @@ Partial Public Class Form1
                 If active_wp_type = 3 And Not (activeitem = -1) Then
                     Map_indicator_X_long = (T_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lon - Map_lon_ref) * Pix_x_2_Lon + CX
                     Map_indicator_Y_long = (Map_lat_ref - T_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lat) * Pix_y_2_Lat + CY
+                End If
+
+                If active_wp_type = 4 And Not (activeitem = -1) Then
+                    Map_indicator_X_long = (R_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lon - Map_lon_ref) * Pix_x_2_Lon + CX
+                    Map_indicator_Y_long = (Map_lat_ref - R_positions(CInt(ListView1.Items(activeitem).SubItems(0).Text)).lat) * Pix_y_2_Lat + CY
                 End If
 
                 If Map_rotate_angle > 0 Then
@@ -1265,6 +1270,7 @@ Partial Public Class Form1
             End If
 
             g.DrawRectangle(myoutpen, 0, 0, Map_Base.Size.Width - 1, Map_Base.Size.Height - 1)
+            g.Dispose()
             ' The finished bitmap is shown only after all drawing is complete, so a half-drawn
             ' frame never appears.
             Map_Base.Image = map_offscreen
@@ -1291,7 +1297,7 @@ Partial Public Class Form1
                 ' current scale. The bounding box is a square of that size in degrees, centred on
                 ' the position. For example, width 240 with Pix_x_2_Lon 10000 gives 0.024.
                 angularDistance = timage_width / Pix_x_2_Lon
-                address_text = "http://www.terraserver-usa.com/ogcmap.ashx?version=1.1.1&request=GetMap&Layers=" & Terra_map_type_String & "&Styles=Geo Grid White&SRS=EPSG:4326&BBOX=" & (long_up - 0.5 * angularDistance).ToString & "," & (lat_up - 0.5 * angularDistance).ToString & "," & (long_up + 0.5 * angularDistance).ToString & "," & (lat_up + 0.5 * angularDistance).ToString & "&width=" & timage_width.ToString & "&height=" & timage_height.ToString & "&format=image/jpeg&Exceptions=se_xml"
+                address_text = "http://www.terraserver-usa.com/ogcmap.ashx?version=1.1.1&request=GetMap&Layers=" & Terra_map_type_String & "&Styles=Geo Grid White&SRS=EPSG:4326&BBOX=" & (long_up - 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (lat_up - 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (long_up + 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "," & (lat_up + 0.5 * angularDistance).ToString.Replace(Decimal_digit, ".") & "&width=" & timage_width.ToString & "&height=" & timage_height.ToString & "&format=image/jpeg&Exceptions=se_xml"
                 Try
                     Dim request As HttpWebRequest = WebRequest.Create(address_text)
                     ' The request runs synchronously inside the drawing call, so the screen can
@@ -1450,11 +1456,11 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub Load_available_map(ByVal map_index As Integer)
         Map_fname = Available_maps_name(map_index)
+        Dim MapImageDetails As StreamReader = Nothing
         Try
-            Dim MapImageDetails As StreamReader
-            ' Everything from the first "." in Map_fname is replaced with ".gmi" to name the
+            ' Everything from the last "." in Map_fname is replaced with ".gmi" to name the
             ' calibration file.
-            MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+            MapImageDetails = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
             ' The file has ten lines: Set1_x, Set1_y, Set2_x, Set2_y, Set1_lon, Set1_lat,
             ' Set2_lon, Set2_lat, width and height. Decimals are written with "." and swapped
             ' for Decimal_digit, because CDbl parses by the current culture.
@@ -1473,6 +1479,7 @@ Partial Public Class Form1
             If Map_scale > 8 Then Map_scale = 1
             Map_settings()
         Catch
+            If Not MapImageDetails Is Nothing Then MapImageDetails.Close()
         End Try
 
         ShowMyMap()
