@@ -111,9 +111,9 @@ Partial Public Class Form1
                         Me.ShowMyMap()
                     Else
                         Try
-                            ' The sidecar name replaces everything from the first "." with ".gmi",
+                            ' The sidecar name replaces everything from the last "." with ".gmi",
                             ' so "map.jpg" becomes "map.gmi".
-                            Dim s1 As New System.IO.StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+                            Dim s1 As New System.IO.StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                             Set1_x = CInt(s1.ReadLine)
                             ' w_gmi is set only after the first .gmi line parses. In the Catch it
                             ' tells a missing or unreadable file (w_gmi = 0, map left
@@ -166,13 +166,18 @@ Partial Public Class Form1
                                     map_offscreen.Dispose()
                                 End If
 
-                                MyMap = New Bitmap(Map_fname)
+                                ' A picture that does not load is left to ShowMyMap below, which
+                                ' hides the map and reports it.
+                                Try
+                                    MyMap = New Bitmap(Map_fname)
 
-                                Map_width = MyMap.Width
-                                Map_height = MyMap.Height
+                                    Map_width = MyMap.Width
+                                    Map_height = MyMap.Height
 
-                                MyMap.Dispose()
-                                Me.Map_settings()
+                                    MyMap.Dispose()
+                                    Me.Map_settings()
+                                Catch
+                                End Try
                             End If
                         End Try
 

@@ -427,11 +427,10 @@ Partial Public Class Form1
             'Loading GMI maps
             Try
                 Dim georef_gmi As StreamReader
-                ' The companion file name is cut at the first "." in the whole path. For example,
-                ' "\Maps\city.jpg" gives "\Maps\city.gmi", but a dot in a folder name cuts the
-                ' path there. A name with no dot, including an empty Map_fname, throws and is
-                ' caught below.
-                georef_gmi = New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), (Map_fname.Length - Map_fname.IndexOf("."))) & ".gmi")
+                ' The companion file name is cut at the last "." in the whole path. For example,
+                ' "\Maps\city.jpg" gives "\Maps\city.gmi". A name with no dot, including an empty
+                ' Map_fname, throws and is caught below.
+                georef_gmi = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), (Map_fname.Length - Map_fname.LastIndexOf("."))) & ".gmi")
                 Set1_x = CInt(georef_gmi.ReadLine())
                 Set1_y = CInt(georef_gmi.ReadLine())
                 Set2_x = CInt(georef_gmi.ReadLine())

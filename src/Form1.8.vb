@@ -136,10 +136,10 @@ Partial Public Class Form1
                 ShowMyMap()
             Else
                 Try
-                    ' The calibration file is the path up to its first "." plus ".gmi". Example:
-                    ' \Maps\a.b.jpg gives \Maps\a.gmi. A path without a dot throws inside this
+                    ' The calibration file is the path up to its last "." plus ".gmi". Example:
+                    ' \Maps\a.b.jpg gives \Maps\a.b.gmi. A path without a dot throws inside this
                     ' Try.
-                    Dim Reader As New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+                    Dim Reader As New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                     Set1_x = CInt(Reader.ReadLine)
                     ' Set once the first line parses. A missing file or bad first line leaves 0,
                     ' meaning uncalibrated. A later failure takes the size from the image instead.
@@ -182,12 +182,16 @@ Partial Public Class Form1
                         If Not (map_offscreen Is Nothing) Then
                             map_offscreen.Dispose()
                         End If
-                        ' An exception here is not covered by this Try and leaves the handler.
-                        MyMap = New System.Drawing.Bitmap(Map_fname)
-                        Map_width = MyMap.Width
-                        Map_height = MyMap.Height
-                        MyMap.Dispose()
-                        Map_settings()
+                        ' A picture that does not load is left to ShowMyMap below, which hides the
+                        ' map and reports it.
+                        Try
+                            MyMap = New System.Drawing.Bitmap(Map_fname)
+                            Map_width = MyMap.Width
+                            Map_height = MyMap.Height
+                            MyMap.Dispose()
+                            Map_settings()
+                        Catch
+                        End Try
                     End If
                 End Try
                 Hide_All(False)

@@ -68,9 +68,9 @@ Partial Public Class Form1
             Try  ' regenerate gmi file (to make sure set1 and set 2 are always in separate lines!).
                 If Me.Map_calibrated = True And map_from_GTM = 0 Then
                     Dim filecop As String = GetAppPath()
-                    ' The .gmi name is the map name cut at its first "." and is overwritten each
+                    ' The .gmi name is the map name cut at its last "." and is overwritten each
                     ' time.
-                    Dim Mystream As StreamWriter = New StreamWriter(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi", False)
+                    Dim Mystream As StreamWriter = New StreamWriter(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi", False)
                     Mystream.WriteLine(Set1_x)
                     Mystream.WriteLine(Set1_y)
                     Mystream.WriteLine(Set2_x)

@@ -128,6 +128,33 @@ Public Class MapTests
                 ' A width of 0 is taken from the picture, and the .gmi is written again with it.
                 Assert.Equal({"400", "300", map}, IO.File.ReadAllLines(Path.ChangeExtension(map, ".gmi")).Skip(8))
             End Sub)
+        ' The main menu's map button opens the picker while no map is set yet: a picture in a
+        ' folder with a dot in its name finds its .gmi, and a picture that does not load beside
+        ' its .gmi gives the map error instead of ending the program (also through MenuItem25).
+        Dim folder As String = TempFile(".v2")
+        Dim good As String = Path.Combine(folder, "map.png")
+        Dim bad As String = Path.Combine(folder, "bad.png")
+        Directory.CreateDirectory(folder)
+        Try
+            IO.File.Move(NewMap(400, 300, Color.Green), good)
+            IO.File.WriteAllLines(Path.ChangeExtension(good, ".gmi"), Calibration)
+            IO.File.WriteAllText(bad, "not a picture")
+            IO.File.WriteAllLines(Path.ChangeExtension(bad, ".gmi"), Calibration)
+            Using form As Form1 = Ui.Start()
+                Dim pick = Function(file As String) As List(Of String)
+                               form.Map_fname = "Map name here..."
+                               Dim vga As Integer = form.is_PDA_VGA
+                               Return Answering(Sub() GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(form.Main_menu, {New MouseEventArgs(MouseButtons.Left, 1, 150 * vga, 60 * vga, 0)}), file)
+                           End Function
+                Assert.Empty(pick(good))
+                Assert.True(form.Map_calibrated)
+                Assert.Equal({45.5, 9.0}, {form.Map_lat_ref, form.Map_lon_ref})
+                Assert.Equal({Msg(109, 102)}, pick(bad))
+                Assert.Equal({Msg(109, 102)}, OpenMap(form, bad))
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
     End Sub
 
     <Fact>
