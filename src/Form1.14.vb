@@ -75,8 +75,9 @@ Partial Public Class Form1
                     ' name.
                     If Map_fname.Substring(Map_fname.Length - 3).ToLower = "gtm" Then
 
+                        Dim s1 As System.IO.StreamReader = Nothing
                         Try
-                            Dim s1 As New System.IO.StreamReader(Map_fname)
+                            s1 = New System.IO.StreamReader(Map_fname)
                             Dim header_length As Integer = CInt(s1.ReadLine)
                             header_length = header_length + header_length.ToString.Length
 
@@ -101,6 +102,7 @@ Partial Public Class Form1
                             ' read before the failing line keep their new values.
                             map_from_GTM = 1
                         Catch ex As Exception
+                            If Not s1 Is Nothing Then s1.Close()
                         End Try
 
                         Me.Hide_All(False)
@@ -110,10 +112,11 @@ Partial Public Class Form1
                         Me.Map_settings()
                         Me.ShowMyMap()
                     Else
+                        Dim s1 As System.IO.StreamReader = Nothing
                         Try
                             ' The sidecar name replaces everything from the last "." with ".gmi",
                             ' so "map.jpg" becomes "map.gmi".
-                            Dim s1 As New System.IO.StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
+                            s1 = New System.IO.StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                             Set1_x = CInt(s1.ReadLine)
                             ' w_gmi is set only after the first .gmi line parses. In the Catch it
                             ' tells a missing or unreadable file (w_gmi = 0, map left
@@ -152,6 +155,7 @@ Partial Public Class Form1
                             Me.Map_settings()
 
                         Catch
+                            If Not s1 Is Nothing Then s1.Close()
                             If w_gmi = 0 Then
                                 Set1_lat = 255
                                 Set2_lat = 255

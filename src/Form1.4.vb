@@ -211,6 +211,7 @@ Partial Public Class Form1
             show_latlon = CType(sr.ReadLine(), Byte)
             sr.Close()
         Catch
+            If Not sr Is Nothing Then sr.Close()
             Port = 1
             BRate = "4800"
             Track_AS = 1
@@ -392,9 +393,8 @@ Partial Public Class Form1
         ' extension match ignores case.
         If Len(Map_fname) >= 3 AndAlso Map_fname.Substring(Map_fname.Length - 3).ToLower() = "gtm" Then
             'Loading GTM maps
+            Dim georef_gtm As StreamReader = Nothing
             Try
-                Dim georef_gtm As StreamReader
-
                 georef_gtm = New StreamReader(Map_fname)
                 Dim new_offset As Integer
                 ' A GTM file begins with an offset line, followed by the same calibration fields
@@ -417,6 +417,7 @@ Partial Public Class Form1
                 Map_settings()
                 map_from_GTM = 1
             Catch
+                If Not georef_gtm Is Nothing Then georef_gtm.Close()
                 ' Any read or parse error leaves the map uncalibrated. The Set1 and Set2 pixel
                 ' fields may then hold values read before the error.
                 Set1_lat = 255
@@ -425,8 +426,8 @@ Partial Public Class Form1
             End Try
         Else
             'Loading GMI maps
+            Dim georef_gmi As StreamReader = Nothing
             Try
-                Dim georef_gmi As StreamReader
                 ' The companion file name is cut at the last "." in the whole path. For example,
                 ' "\Maps\city.jpg" gives "\Maps\city.gmi". A name with no dot, including an empty
                 ' Map_fname, throws and is caught below.
@@ -445,6 +446,7 @@ Partial Public Class Form1
                 Map_settings()
                 map_from_GTM = 0
             Catch
+                If Not georef_gmi Is Nothing Then georef_gmi.Close()
                 Set1_lat = 255
                 Set2_lat = 255
                 Map_calibrated = False

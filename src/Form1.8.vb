@@ -105,8 +105,9 @@ Partial Public Class Form1
             ' The file type is chosen from the last three characters of the name, compared in
             ' lower case.
             If Map_fname.Substring(Map_fname.Length - 3).ToLower = "gtm" Then
+                Dim Reader As StreamReader = Nothing
                 Try
-                    Dim Reader As New StreamReader(Map_fname)
+                    Reader = New StreamReader(Map_fname)
                     ' The first line of a .gtm file comes before the calibration points, so it is
                     ' read first and the following reads start at Set1_x.
                     Dim tx As Integer = CInt(Reader.ReadLine)
@@ -128,6 +129,7 @@ Partial Public Class Form1
                     ' flag stays 0, and the steps below still run.
                     map_from_GTM = 1
                 Catch ex As Exception
+                    If Not Reader Is Nothing Then Reader.Close()
                 End Try
                 Hide_All(False)
                 MenuItem111.Checked = False
@@ -135,11 +137,12 @@ Partial Public Class Form1
                 Map_settings()
                 ShowMyMap()
             Else
+                Dim Reader As StreamReader = Nothing
                 Try
                     ' The calibration file is the path up to its last "." plus ".gmi". Example:
                     ' \Maps\a.b.jpg gives \Maps\a.b.gmi. A path without a dot throws inside this
                     ' Try.
-                    Dim Reader As New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
+                    Reader = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                     Set1_x = CInt(Reader.ReadLine)
                     ' Set once the first line parses. A missing file or bad first line leaves 0,
                     ' meaning uncalibrated. A later failure takes the size from the image instead.
@@ -170,6 +173,7 @@ Partial Public Class Form1
                     End If
                     Map_settings()
                 Catch
+                    If Not Reader Is Nothing Then Reader.Close()
                     If stato_lettura = 0 Then
                         ' 255 lies outside -90..90, so these values can never be real latitudes.
                         Set1_lat = 255
