@@ -105,8 +105,9 @@ Partial Public Class Form1
             ' The file type is chosen from the last three characters of the name, compared in
             ' lower case.
             If Map_fname.Substring(Map_fname.Length - 3).ToLower = "gtm" Then
+                Dim Reader As StreamReader = Nothing
                 Try
-                    Dim Reader As New StreamReader(Map_fname)
+                    Reader = New StreamReader(Map_fname)
                     ' The first line of a .gtm file comes before the calibration points, so it is
                     ' read first and the following reads start at Set1_x.
                     Dim tx As Integer = CInt(Reader.ReadLine)
@@ -128,6 +129,7 @@ Partial Public Class Form1
                     ' flag stays 0, and the steps below still run.
                     map_from_GTM = 1
                 Catch ex As Exception
+                    If Not Reader Is Nothing Then Reader.Close()
                 End Try
                 Hide_All(False)
                 MenuItem111.Checked = False
@@ -135,11 +137,12 @@ Partial Public Class Form1
                 Map_settings()
                 ShowMyMap()
             Else
+                Dim Reader As StreamReader = Nothing
                 Try
-                    ' The calibration file is the path up to its first "." plus ".gmi". Example:
-                    ' \Maps\a.b.jpg gives \Maps\a.gmi. A path without a dot throws inside this
+                    ' The calibration file is the path up to its last "." plus ".gmi". Example:
+                    ' \Maps\a.b.jpg gives \Maps\a.b.gmi. A path without a dot throws inside this
                     ' Try.
-                    Dim Reader As New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+                    Reader = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                     Set1_x = CInt(Reader.ReadLine)
                     ' Set once the first line parses. A missing file or bad first line leaves 0,
                     ' meaning uncalibrated. A later failure takes the size from the image instead.
@@ -170,6 +173,7 @@ Partial Public Class Form1
                     End If
                     Map_settings()
                 Catch
+                    If Not Reader Is Nothing Then Reader.Close()
                     If stato_lettura = 0 Then
                         ' 255 lies outside -90..90, so these values can never be real latitudes.
                         Set1_lat = 255
@@ -182,12 +186,16 @@ Partial Public Class Form1
                         If Not (map_offscreen Is Nothing) Then
                             map_offscreen.Dispose()
                         End If
-                        ' An exception here is not covered by this Try and leaves the handler.
-                        MyMap = New System.Drawing.Bitmap(Map_fname)
-                        Map_width = MyMap.Width
-                        Map_height = MyMap.Height
-                        MyMap.Dispose()
-                        Map_settings()
+                        ' A picture that does not load is left to ShowMyMap below, which hides the
+                        ' map and reports it.
+                        Try
+                            MyMap = New System.Drawing.Bitmap(Map_fname)
+                            Map_width = MyMap.Width
+                            Map_height = MyMap.Height
+                            MyMap.Dispose()
+                            Map_settings()
+                        Catch
+                        End Try
                     End If
                 End Try
                 Hide_All(False)
