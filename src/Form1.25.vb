@@ -525,8 +525,9 @@ Partial Public Class Form1
 
         If Map_calibrated And Backup_map_availability And Auto_select = 1 And (Math.Abs(Pix_x_2_Lon / Available_maps_scale(Available_maps_list_index)) < 2 Or Actual_scale_mode_query_zoomout) And Terra_image_mode = 0 Then
             Map_fname = Available_maps_name(Available_maps_list_index)
+            Dim myFile_gmi As StreamReader = Nothing
             Try
-                Dim myFile_gmi As New StreamReader(Map_fname.Remove(Map_fname.IndexOf("."), Map_fname.Length - Map_fname.IndexOf(".")) & ".gmi")
+                myFile_gmi = New StreamReader(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi")
                 Set1_x = myFile_gmi.ReadLine
                 Set1_y = myFile_gmi.ReadLine
                 Set2_x = myFile_gmi.ReadLine
@@ -541,6 +542,7 @@ Partial Public Class Form1
                 Map_scale = 1
                 Map_settings()
             Catch
+                If Not myFile_gmi Is Nothing Then myFile_gmi.Close()
             End Try
             ShowMyMap()
             cx = Me.Map_Base.Size.Width / 2 - (Actual_mouse_lon - Map_lon_ref) * Pix_x_2_Lon
