@@ -104,9 +104,6 @@ Partial Public Class Form1
                 Next
         End Select
         ListView1.EndUpdate()
-        ' The handlers act on the selected rows one after another with indexes taken before any
-        ' change (Del_butt_Click), so only one row may be selected.
-        ListView1.MultiSelect = False
         ListView1.Height = l_height * is_PDA_VGA
         ListView1.Top = l_top * is_PDA_VGA
         ListView1.Visible = True

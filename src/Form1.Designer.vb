@@ -1856,7 +1856,6 @@ Partial Class Form1
         Me.ListView1.FullRowSelect = True
         Me.ListView1.HideSelection = False
         Me.ListView1.Location = New System.Drawing.Point(0, 47)
-        Me.ListView1.MultiSelect = False
         Me.ListView1.Name = "ListView1"
         Me.ListView1.Size = New System.Drawing.Size(240, 152)
         Me.ListView1.View = System.Windows.Forms.View.Details

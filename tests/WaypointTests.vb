@@ -131,11 +131,10 @@ Public Class WaypointTests
                 Assert.Equal(105.0, mark.alt, 6)
             End Sub)
 
-        ' Two marks deleted at once (the list is made single-select; the handler takes several).
+        ' Two marks selected together are deleted at once.
         WithMyPos(Gpx(Home, Hotel, Cache),
             Sub(form)
                 form.MenuItem31.PerformClick()
-                form.ListView1.MultiSelect = True
                 form.ListView1.Items(0).Selected = True
                 form.ListView1.Items(1).Selected = True
                 Answering(Sub() form.MenuItem176.PerformClick())
