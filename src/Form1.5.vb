@@ -334,11 +334,11 @@ Partial Public Class Form1
                 End If
 
 
-                If sSerial.LastIndexOf("$") > 0 Then
-                    ' Keeps the text from one character before the last "$" onward for the next
-                    ' chunk. The final sentence is carried even when it already ends in a
-                    ' checksum, so it is scanned again with the next chunk.
-                    From_Last_Sentence = sSerial.Remove(0, sSerial.LastIndexOf("$") - 1)
+                If sSerial.LastIndexOf("$") > -1 And sSerial.IndexOf("*", sSerial.LastIndexOf("$") + 1) = -1 Then
+                    ' Keeps the text from the last "$" onward for the next chunk, only while it
+                    ' has no "*" yet: a sentence with its checksum marker is whole and was taken
+                    ' by the scans above.
+                    From_Last_Sentence = sSerial.Remove(0, sSerial.LastIndexOf("$"))
                 Else
                     From_Last_Sentence = ""
                 End If

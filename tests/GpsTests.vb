@@ -361,6 +361,11 @@ Public Class GpsTests
                 Receive(form, Munich)
                 Dim logged() As String = File.ReadAllLines(log).Where(Function(l) l <> "").ToArray()
                 Assert.Equal(Munich.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries), logged)
+                ' The next chunk logs its own sentences, and the last one of the first chunk not again.
+                Dim second As String = Fix("123521", "4807.200", "01131.200", "022.4", "545.4")
+                Receive(form, second)
+                logged = File.ReadAllLines(log).Where(Function(l) l <> "").ToArray()
+                Assert.Equal((Munich & second).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries), logged)
                 shown = Answering(Sub() form.MenuItem173.PerformClick())
                 Assert.Equal({"NMEA " & Form1.Language(245) & ": " & Form1.Language(26)}, Prompts(shown))
                 Receive(form, Fix("123520", "4807.100", "01131.100", "022.4", "545.4"))
