@@ -412,8 +412,9 @@ Partial Public Class Form1
                         rest = rest.Remove(0, rest.IndexOf("GPVTG") + sentence.Length)
                     Loop
                 End If
-                If chunk.LastIndexOf("$") > -1 Then
-                    From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$") - 1)
+                ' As in SerialPort_DataReceived, only a last sentence without its "*" is kept.
+                If chunk.LastIndexOf("$") > -1 And chunk.IndexOf("*", chunk.LastIndexOf("$") + 1) = -1 Then
+                    From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$"))
                 Else
                     From_Last_Logged_Sentence = ""
                 End If

@@ -402,6 +402,16 @@ Public Class GpsTests
                 Assert.False(form.Timer1.Enabled)
                 Assert.True(form.Start_butt.Visible)
             End Using
+            ' A log of one sentence: the chunk's only "$" is its first character.
+            File.WriteAllText(log, Nmea("GPRMC,123600,A,4807.500,N,01131.500,E,010.0,084.4,230394,003.1,W"))
+            Using form As Form1 = Ui.Start()
+                Answering(Sub() form.MenuItem172.PerformClick(), log)
+                Tick(form, "Timer8")
+                Assert.Equal("", form.From_Last_Logged_Sentence)
+                Tick(form, "Timer1")
+                Assert.Equal(48.125, Form1.GPS_Lat, 6)
+                Assert.Equal(11.525, Form1.GPS_Lon, 6)
+            End Using
         Finally
             File.Delete(log)
         End Try
