@@ -192,9 +192,11 @@ Partial Public Class Form1
                 If Calc_Lon_1 < 0 Or Lon_minus_sign Then Target_Lon = -1 * Target_Lon
 
                 ' Target_Lat and Target_Lon are already overwritten when this check fails, so they
-                ' keep the rejected values. isTarget and the display are left unchanged.
+                ' keep the rejected values. isTarget and the display are left unchanged: the entry
+                ' stays open, also when it was opened from the main screen (Menu_invoke).
                 If (Target_Lat > 90 Or Target_Lat < -90 Or Target_Lon > 180 Or Target_Lon < -180) Then
                     MsgBox(Language(101), 48, Language(102))
+                    Exit Sub
                 Else
                     Hide_All(True)
                     ' Datum_f picks the display format: 0 is full, 1 is short, any other value

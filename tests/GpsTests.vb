@@ -206,6 +206,13 @@ Public Class GpsTests
     <Fact>
     Public Sub The_compass_points_at_the_typed_target_and_Zoom_Compass_opens_the_big_one()
         Using form As Form1 = Ui.Start()
+            ' A target out of range, typed after the main screen's navigate zone: the warning, and
+            ' the entry stays open instead of the compass.
+            Invoke(form, "Main_menu_MouseDown", form.Main_menu, New MouseEventArgs(MouseButtons.Left, 1, 50 * form.is_PDA_VGA, 100 * form.is_PDA_VGA, 0))
+            form.TextBox3.Text = "95"
+            Assert.Equal({Form1.Language(101) & "|" & Form1.Language(102)}, Answering(Sub() Click(form.OK_Target)))
+            Assert.True(form.OK_Target.Visible)
+            Assert.False(form.DigitCompass_base.Visible)
             Dim shown As List(Of String) = Answering(Sub() form.MenuItem37.PerformClick())
             Assert.Equal({Form1.Language(108) & "|" & Form1.Language(102)}, shown)
             ' Target 48°10'00"N 11°35'00"E, north-east of the fix.
