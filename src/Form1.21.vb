@@ -21,7 +21,7 @@ Partial Public Class Form1
             Dim answer As MsgBoxResult = MsgBox(Language(221), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Language(115))
             If answer = MsgBoxResult.Yes Then
                 Dim line As String
-                Dim reader As StreamReader
+                Dim reader As StreamReader = Nothing
                 Dim fields() As String
                 Dim bearing1, bearing2, segmentDist As Double
                 Dim listVisible As Boolean
@@ -95,15 +95,20 @@ Partial Public Class Form1
                             End If
                         Loop While Not line Is Nothing
                         reader.Close()
-                        ' Refresh the list only when it is showing route points (type 4), and keep
-                        ' the visibility it had before.
-                        If active_wp_type = 4 Then
-                            listVisible = ListView1.Visible
-                            ListView1_upload()
-                            ListView1.Visible = listVisible
-                        End If
                     Catch ex As Exception
+                        ' A line that fails to parse adds no point: slot r_max, which it was being
+                        ' read into, is dropped. The points before it stay, and the error is shown.
+                        If Not line Is Nothing Then r_max = r_max - 1
+                        If Not reader Is Nothing Then reader.Close()
+                        MsgBox(ex.Message)
                     End Try
+                    ' Refresh the list only when it is showing route points (type 4), and keep
+                    ' the visibility it had before.
+                    If active_wp_type = 4 Then
+                        listVisible = ListView1.Visible
+                        ListView1_upload()
+                        ListView1.Visible = listVisible
+                    End If
                 End If
                 If OpenFileDialog6.FileName.ToLower().EndsWith("gpx") Then
                     Parse_routepoints_from_gpx(ProgressBar2, OpenFileDialog6.FileName, 1)

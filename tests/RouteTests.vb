@@ -159,6 +159,7 @@ Public Class RouteTests
             "<desc><![CDATA[Bridge & gate]]></desc><type>Routepoint</type></rtept><rtept lat=""47.51"" lon=""19.06""><ele>110</ele>" &
             "<time>2006-07-13T15:38:35Z</time></rtept></rte></gpx>")
         Dim trk As String = Write(".trk", Recorded & "47.52;19.06;111;12.5;1152805115" & vbCrLf & "47.52;19.08;112;14;2006-07-13 15:39:35" & vbCrLf)
+        Dim cut As String = Write(".trk", Recorded & "47.53;19.1;113;15;1152805235" & vbCrLf & "47.54;19.12" & vbCrLf & "47.55;19.14;115;15;1152805295" & vbCrLf)
         Try
             Using form As Form1 = Ui.Start()
                 Add_route_point(form, "10", "0", "10", "0", "old")
@@ -180,9 +181,19 @@ Public Class RouteTests
                 Assert.Equal({"Point (3)", "Routepoint", "Trackpoint"}, {r(3).name, r(3).type, r(3).desc})
                 Assert.Equal(19.08, r(4).lon)
                 Assert.Equal(1152805175L, r(4).rec_date)
+
+                ' A line cut short stops the import with its error; the points before it are
+                ' added, and the route list shows them.
+                form.ComboBox2.SelectedIndex = 4
+                shown = Answering(Sub() form.MenuItem161.PerformClick(), cut)
+                Assert.Equal(2, shown.Count)
+                Assert.Equal(5, form.r_max)
+                Assert.Equal(5, form.ListView1.Items.Count)
+                r = Field(form, "R_positions")
+                Assert.Equal({47.53, 19.1}, {r(5).lat, r(5).lon})
             End Using
         Finally
-            File.Delete(gpx) : File.Delete(trk)
+            File.Delete(gpx) : File.Delete(trk) : File.Delete(cut)
         End Try
     End Sub
 
