@@ -54,8 +54,9 @@ Partial Public Class Form1
                                     ' And binds tighter than Or, so this reads as (bearing change
                                     ' under 15 and speed change under 25) or segment under 25. For
                                     ' example, bearings 40 and 52 with speeds 30 and 45 merge. So
-                                    ' do any two bearings when the segment is 20 long.
-                                    If Math.Abs(bearing1 - bearing2) < 15 And Math.Abs(R_positions(r_max - 2).speed - R_positions(r_max - 1).speed) < 25 Or segmentDist < 25 Then
+                                    ' do any two bearings when the segment is 20 long. The change is
+                                    ' taken around the circle, so 179 and -179 are 2 apart.
+                                    If Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And Math.Abs(R_positions(r_max - 2).speed - R_positions(r_max - 1).speed) < 25 Or segmentDist < 25 Then
                                         ' To merge, drop the middle point by copying the newest
                                         ' point over it. The next line's fields are then written
                                         ' into slot r_max, which now holds the copy.
