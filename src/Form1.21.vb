@@ -281,6 +281,11 @@ Partial Public Class Form1
                 Timer6.Enabled = True
                 Timer8.Enabled = True
             Catch ex As Exception
+                ' The file could not be read: no replay runs, so it is not left active.
+                NMEA_active = False
+                MenuItem173.Text = "Start"
+                MenuItem173.Enabled = False
+                MsgBox(ex.Message)
             End Try
         End If
     End Sub
