@@ -13,6 +13,9 @@ Partial Public Class Form1
         Try
             Application.Run(New Form1())
         Catch ex As Exception
+            ' An exception that ends Application.Run (under Mono, one from a timer tick) is shown
+            ' before the program closes.
+            MsgBox(ex.Message)
         End Try
     End Sub
 
