@@ -21,7 +21,7 @@ Partial Public Class Form1
             Dim answer As MsgBoxResult = MsgBox(Language(221), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Language(115))
             If answer = MsgBoxResult.Yes Then
                 Dim line As String
-                Dim reader As StreamReader
+                Dim reader As StreamReader = Nothing
                 Dim fields() As String
                 Dim bearing1, bearing2, segmentDist As Double
                 Dim listVisible As Boolean
@@ -54,8 +54,9 @@ Partial Public Class Form1
                                     ' And binds tighter than Or, so this reads as (bearing change
                                     ' under 15 and speed change under 25) or segment under 25. For
                                     ' example, bearings 40 and 52 with speeds 30 and 45 merge. So
-                                    ' do any two bearings when the segment is 20 long.
-                                    If Math.Abs(bearing1 - bearing2) < 15 And Math.Abs(R_positions(r_max - 2).speed - R_positions(r_max - 1).speed) < 25 Or segmentDist < 25 Then
+                                    ' do any two bearings when the segment is 20 long. The change is
+                                    ' taken around the circle, so 179 and -179 are 2 apart.
+                                    If Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And Math.Abs(R_positions(r_max - 2).speed - R_positions(r_max - 1).speed) < 25 Or segmentDist < 25 Then
                                         ' To merge, drop the middle point by copying the newest
                                         ' point over it. The next line's fields are then written
                                         ' into slot r_max, which now holds the copy.
@@ -95,15 +96,20 @@ Partial Public Class Form1
                             End If
                         Loop While Not line Is Nothing
                         reader.Close()
-                        ' Refresh the list only when it is showing route points (type 4), and keep
-                        ' the visibility it had before.
-                        If active_wp_type = 4 Then
-                            listVisible = ListView1.Visible
-                            ListView1_upload()
-                            ListView1.Visible = listVisible
-                        End If
                     Catch ex As Exception
+                        ' A line that fails to parse adds no point: slot r_max, which it was being
+                        ' read into, is dropped. The points before it stay, and the error is shown.
+                        If Not line Is Nothing Then r_max = r_max - 1
+                        If Not reader Is Nothing Then reader.Close()
+                        MsgBox(ex.Message)
                     End Try
+                    ' Refresh the list only when it is showing route points (type 4), and keep
+                    ' the visibility it had before.
+                    If active_wp_type = 4 Then
+                        listVisible = ListView1.Visible
+                        ListView1_upload()
+                        ListView1.Visible = listVisible
+                    End If
                 End If
                 If OpenFileDialog6.FileName.ToLower().EndsWith("gpx") Then
                     Parse_routepoints_from_gpx(ProgressBar2, OpenFileDialog6.FileName, 1)
@@ -275,6 +281,11 @@ Partial Public Class Form1
                 Timer6.Enabled = True
                 Timer8.Enabled = True
             Catch ex As Exception
+                ' The file could not be read: no replay runs, so it is not left active.
+                NMEA_active = False
+                MenuItem173.Text = "Start"
+                MenuItem173.Enabled = False
+                MsgBox(ex.Message)
             End Try
         End If
     End Sub
@@ -412,8 +423,9 @@ Partial Public Class Form1
                         rest = rest.Remove(0, rest.IndexOf("GPVTG") + sentence.Length)
                     Loop
                 End If
-                If chunk.LastIndexOf("$") > -1 Then
-                    From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$") - 1)
+                ' As in SerialPort_DataReceived, only a last sentence without its "*" is kept.
+                If chunk.LastIndexOf("$") > -1 And chunk.IndexOf("*", chunk.LastIndexOf("$") + 1) = -1 Then
+                    From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$"))
                 Else
                     From_Last_Logged_Sentence = ""
                 End If

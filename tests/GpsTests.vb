@@ -206,6 +206,13 @@ Public Class GpsTests
     <Fact>
     Public Sub The_compass_points_at_the_typed_target_and_Zoom_Compass_opens_the_big_one()
         Using form As Form1 = Ui.Start()
+            ' A target out of range, typed after the main screen's navigate zone: the warning, and
+            ' the entry stays open instead of the compass.
+            Invoke(form, "Main_menu_MouseDown", form.Main_menu, New MouseEventArgs(MouseButtons.Left, 1, 50 * form.is_PDA_VGA, 100 * form.is_PDA_VGA, 0))
+            form.TextBox3.Text = "95"
+            Assert.Equal({Form1.Language(101) & "|" & Form1.Language(102)}, Answering(Sub() Click(form.OK_Target)))
+            Assert.True(form.OK_Target.Visible)
+            Assert.False(form.DigitCompass_base.Visible)
             Dim shown As List(Of String) = Answering(Sub() form.MenuItem37.PerformClick())
             Assert.Equal({Form1.Language(108) & "|" & Form1.Language(102)}, shown)
             ' Target 48°10'00"N 11°35'00"E, north-east of the fix.
@@ -361,6 +368,11 @@ Public Class GpsTests
                 Receive(form, Munich)
                 Dim logged() As String = File.ReadAllLines(log).Where(Function(l) l <> "").ToArray()
                 Assert.Equal(Munich.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries), logged)
+                ' The next chunk logs its own sentences, and the last one of the first chunk not again.
+                Dim second As String = Fix("123521", "4807.200", "01131.200", "022.4", "545.4")
+                Receive(form, second)
+                logged = File.ReadAllLines(log).Where(Function(l) l <> "").ToArray()
+                Assert.Equal((Munich & second).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries), logged)
                 shown = Answering(Sub() form.MenuItem173.PerformClick())
                 Assert.Equal({"NMEA " & Form1.Language(245) & ": " & Form1.Language(26)}, Prompts(shown))
                 Receive(form, Fix("123520", "4807.100", "01131.100", "022.4", "545.4"))
@@ -396,6 +408,16 @@ Public Class GpsTests
                 Assert.Equal({"NMEA " & Form1.Language(224) & ": " & Form1.Language(26)}, Prompts(shown))
                 Assert.False(form.Timer1.Enabled)
                 Assert.True(form.Start_butt.Visible)
+            End Using
+            ' A log of one sentence: the chunk's only "$" is its first character.
+            File.WriteAllText(log, Nmea("GPRMC,123600,A,4807.500,N,01131.500,E,010.0,084.4,230394,003.1,W"))
+            Using form As Form1 = Ui.Start()
+                Answering(Sub() form.MenuItem172.PerformClick(), log)
+                Tick(form, "Timer8")
+                Assert.Equal("", form.From_Last_Logged_Sentence)
+                Tick(form, "Timer1")
+                Assert.Equal(48.125, Form1.GPS_Lat, 6)
+                Assert.Equal(11.525, Form1.GPS_Lon, 6)
             End Using
         Finally
             File.Delete(log)
