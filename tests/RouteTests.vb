@@ -47,6 +47,14 @@ Public Class RouteTests
                 Assert.Equal({47.52, 19.02, 109.5, 20.5}, {t(4).lat, t(4).lon, t(4).alt, t(4).speed})
                 ' The file's own time (metadata) is no point's time.
                 Assert.Equal({1152805235L, 1152805355L}, {t(3).rec_date, t(4).rec_date})
+
+                ' A file that starts with its root element, with no declaration, is read whole.
+                File.WriteAllText(gpx, "<gpx version=""1.1""><metadata><name>Walk</name></metadata><trk><trkseg><trkpt lat=""47.5"" lon=""19.04"" />" &
+                    "<trkpt lat=""47.51"" lon=""19.06"" /></trkseg></trk></gpx>")
+                Answering(Sub() form.MenuItem158.PerformClick(), DialogResult.No, gpx)
+                t = Field(form, "T_positions")
+                Assert.Equal(6, form.t_max)
+                Assert.Equal({47.5, 19.06}, {t(5).lat, t(6).lon})
             End Using
         Finally
             File.Delete(trk) : File.Delete(gpx)
