@@ -204,8 +204,10 @@ Partial Public Class Form1
         Dim t_idx As Integer = -1
         Dim pos_wp As Integer
         Dim Save_pos As Route_data
-        For Each t_idx In lvic
-            pos_wp = Convert.ToInt32(ListView1.Items(t_idx).SubItems(0).Text)
+        ' From the lowest selected row up, so a point just moved down is not met again in the
+        ' next row and moved once more.
+        For t_idx = lvic.Count - 1 To 0 Step -1
+            pos_wp = Convert.ToInt32(ListView1.Items(lvic(t_idx)).SubItems(0).Text)
             ' The last point, r_max, cannot move further down.
             If pos_wp < r_max Then
                 Save_pos = R_positions(pos_wp + 1)

@@ -147,6 +147,15 @@ Public Class RouteTests
             Assert.Equal({"Invalid coordinates. Please check the values entered.|Warning"}, shown)
             Assert.Equal(2, form.r_max)
 
+            ' Two adjacent points moved down at once keep their order and pass the third one. The
+            ' list takes one selection (ListView1_upload); Move down acts on every selected row.
+            Add_route_point(form, "47", "31", "19", "3", "End")
+            form.ListView1.MultiSelect = True
+            form.ListView1.Items(0).Selected = True : form.ListView1.Items(1).Selected = True
+            form.MenuItem179.PerformClick()
+            r = Field(form, "R_positions")
+            Assert.Equal({"End", "Bridge", "Start"}, {r(1).name, r(2).name, r(3).name})
+
             shown = Answering(Sub() form.MenuItem163.PerformClick())
             Assert.Equal({"The current route will be deleted. Continue?|Confirm"}, shown)
             Assert.Equal(0, form.r_max)
