@@ -152,8 +152,8 @@ Partial Public Class Form1
                                 Dim bearing2 As Double = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon)) * Math.Cos(ToRadians(T_positions(t_max).lat)), Math.Cos(ToRadians(T_positions(t_max - 1).lat)) * Math.Sin(ToRadians(T_positions(t_max).lat)) - Math.Sin(ToRadians(T_positions(t_max - 1).lat)) * Math.Cos(ToRadians(T_positions(t_max).lat)) * Math.Cos(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon))) * 180 / Math.PI, 0)
 
                                 Dim distance As Double = GPS_Distance(T_positions(t_max - 2).lat, T_positions(t_max - 2).lon, T_positions(t_max - 1).lat, T_positions(t_max - 1).lon)
-                                If Unit = 1 Then
-                                    ' 3.2808399 is feet per metre, so with Unit = 1 the distance
+                                If Unit <> 0 Then
+                                    ' 3.2808399 is feet per metre, so with Unit 1 or 2 the distance
                                     ' becomes metres before the 25 test; for example 82.02 becomes
                                     ' 25.
                                     distance = distance / 3.2808399
@@ -191,7 +191,7 @@ Partial Public Class Form1
                                 Dim bearing2 As Double = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon)) * Math.Cos(ToRadians(T_positions(t_max).lat)), Math.Cos(ToRadians(T_positions(t_max - 1).lat)) * Math.Sin(ToRadians(T_positions(t_max).lat)) - Math.Sin(ToRadians(T_positions(t_max - 1).lat)) * Math.Cos(ToRadians(T_positions(t_max).lat)) * Math.Cos(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon))) * 180 / Math.PI, 0)
 
                                 Dim distance As Double = GPS_Distance(T_positions(t_max - 2).lat, T_positions(t_max - 2).lon, T_positions(t_max - 1).lat, T_positions(t_max - 1).lon)
-                                If Unit = 1 Then
+                                If Unit <> 0 Then
                                     distance = distance / 3.2808399
                                 End If
                                 If (Math.Abs(bearing1 - bearing2) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then

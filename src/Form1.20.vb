@@ -581,9 +581,9 @@ Partial Public Class Form1
 
                                     brng2 = Math.Round((brng2 * 180 / Math.PI), 0)
                                     x_dist = GPS_Distance(Me.R_positions(r_max - 2).lat, Me.R_positions(r_max - 2).lon, Me.R_positions(r_max - 1).lat, Me.R_positions(r_max - 1).lon)
-                                    If Unit = 1 Then
-                                        ' Under Unit 1 the distance comes back in feet. Dividing
-                                        ' by 3.2808399 brings it to meters before the 25
+                                    If Unit <> 0 Then
+                                        ' Under Units 1 and 2 the distance comes back in feet.
+                                        ' Dividing by 3.2808399 brings it to meters before the 25
                                         ' threshold, so 82 ft becomes about 25 m.
                                         x_dist = x_dist / 3.2808399
                                     End If

@@ -343,7 +343,7 @@ Partial Public Class Form1
     ''' with more than two points.
     ''' </summary>
     Sub Track_simplify()
-        'Removes track points on nearly straight stretches with similar speed, or closer than 25 (feet or meter)
+        'Removes track points on nearly straight stretches with similar speed, or closer than 25 meter
         Dim j As Integer, i As Integer = 1
         Dim Slope1, Slope2, distx As Double
         Dim do_all As Boolean
@@ -356,7 +356,7 @@ Partial Public Class Form1
                 Slope1 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon)) * Math.Cos(ToRadians(T_positions(i - 1).lat)), Math.Cos(ToRadians(T_positions(i - 2).lat)) * Math.Sin(ToRadians(T_positions(i - 1).lat)) - Math.Sin(ToRadians(T_positions(i - 2).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon))) * 180 / Math.PI, 0)
                 Slope2 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 1).lon - T_positions(i).lon)) * Math.Cos(ToRadians(T_positions(i).lat)), Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Sin(ToRadians(T_positions(i).lat)) - Math.Sin(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lon - T_positions(i).lon))) * 180 / Math.PI, 0)
                 distx = GPS_Distance(T_positions(i - 2).lat, T_positions(i - 2).lon, T_positions(i - 1).lat, T_positions(i - 1).lon)
-                If Unit = 1 Then distx = distx / 3.2808399
+                If Unit <> 0 Then distx = distx / 3.2808399
                 ' Point i-1 is dropped when the course bends less than 15 degrees and the speed
                 ' changes by less than 25. It is also dropped when it lies less than 25 from point
                 ' i-2.
