@@ -159,12 +159,13 @@ Partial Public Class Form1
                                     distance = distance / 3.2808399
                                 End If
                                 ' The middle point (t_max - 1) is dropped when the heading turns
-                                ' less than 15 degrees and the speed changes by less than 25, or
-                                ' when it lies within 25 of the point before it. The latest point
+                                ' less than 15 degrees (around the circle, so 179 and -179 are 2
+                                ' apart) and the speed changes by less than 25, or when it lies
+                                ' within 25 of the point before it. The latest point
                                 ' then moves into its slot and the new fix overwrites slot t_max,
                                 ' so t_max stays the same. Example: slots A,B,C with t_max = 3 and
                                 ' a new fix D; if B is redundant the buffer becomes A,C,D.
-                                If (Math.Abs(bearing1 - bearing2) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
+                                If (Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
                                     T_positions(t_max - 1) = T_positions(t_max)
                                 Else
                                     t_max = t_max + 1
@@ -194,7 +195,7 @@ Partial Public Class Form1
                                 If Unit <> 0 Then
                                     distance = distance / 3.2808399
                                 End If
-                                If (Math.Abs(bearing1 - bearing2) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
+                                If (Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
                                     T_positions(t_max - 1) = T_positions(t_max)
                                 Else
                                     t_max = t_max + 1

@@ -589,12 +589,13 @@ Partial Public Class Form1
                                     End If
 
                                     ' Drop the middle point r_max-1 when the two legs meeting
-                                    ' there turn by less than 15 degrees and its speed differs
-                                    ' from the point before by less than 25, or when the leg into
+                                    ' there turn by less than 15 degrees (around the circle, so
+                                    ' 179 and -179 are 2 apart) and its speed differs from the
+                                    ' point before by less than 25, or when the leg into
                                     ' it is shorter than 25. Point r_max is copied over it and
                                     ' r_max is not advanced, so the incoming line is then stored
                                     ' in slot r_max.
-                                    If (Math.Abs(brng1 - brng2) < 15 And Math.Abs(Me.R_positions(r_max - 2).speed - Me.R_positions(r_max - 1).speed) < 25) Or x_dist < 25 Then
+                                    If (Math.Abs(Math.IEEERemainder(brng1 - brng2, 360)) < 15 And Math.Abs(Me.R_positions(r_max - 2).speed - Me.R_positions(r_max - 1).speed) < 25) Or x_dist < 25 Then
 
                                         Me.R_positions(r_max - 1) = Me.R_positions(r_max)
                                         ' Renaming keeps the numbered name in step with the slot

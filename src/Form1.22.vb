@@ -360,7 +360,7 @@ Partial Public Class Form1
                 ' Point i-1 is dropped when the course bends less than 15 degrees and the speed
                 ' changes by less than 25. It is also dropped when it lies less than 25 from point
                 ' i-2.
-                If (Math.Abs(Slope1 - Slope2) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
+                If (Math.Abs(Math.IEEERemainder(Slope1 - Slope2, 360)) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
                     ' Shifting the tail down one place overwrites point i-1. i is not advanced, so
                     ' the point that moved into slot i is next compared with the same i-2.
                     For j = i To t_max
