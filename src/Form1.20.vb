@@ -440,12 +440,13 @@ Partial Public Class Form1
             If Me.OpenFileDialog3.FileName.ToLower.EndsWith("trk") = True Then
                 track_loaded_as_auto = False
                 ' A malformed line ends the load, but points read before it stay in the track.
+                Dim sr As System.IO.StreamReader = Nothing
                 Try
-                    Dim sr As New System.IO.StreamReader(Me.OpenFileDialog3.FileName)
+                    sr = New System.IO.StreamReader(Me.OpenFileDialog3.FileName)
                     ' The first line is always skipped, and the second one too if the first
                     ' contains "GPS". "Auto" in that header marks the track so it is not offered
                     ' for simplification. In an empty file ReadLine returns Nothing and IndexOf
-                    ' throws, so nothing is loaded.
+                    ' throws, so nothing is loaded and the error is shown.
                     Tr_data = sr.ReadLine
                     If Tr_data.IndexOf("GPS") > -1 Then
                         If Tr_data.IndexOf("Auto") > -1 Then
@@ -495,7 +496,10 @@ Partial Public Class Form1
 
                     End If
                 Catch ex As Exception
-
+                    ' The slot of the line that failed holds no whole point, so it is dropped.
+                    If Not Tr_data Is Nothing Then Me.t_max = Me.t_max - 1
+                    If Not sr Is Nothing Then sr.Close()
+                    MsgBox(ex.Message)
                 End Try
 
 
@@ -551,8 +555,9 @@ Partial Public Class Form1
                 Me.Target_type = 0
                 If Me.OpenFileDialog6.FileName.ToLower.EndsWith("trk") = True Then
 
+                    Dim sr As System.IO.StreamReader = Nothing
                     Try
-                        Dim sr As New System.IO.StreamReader(Me.OpenFileDialog6.FileName)
+                        sr = New System.IO.StreamReader(Me.OpenFileDialog6.FileName)
                         Tr_data = sr.ReadLine
                         ' The header rule is the same as for tracks: the first line is always
                         ' skipped, and the second too if the first contains "GPS".
@@ -661,6 +666,10 @@ Partial Public Class Form1
                         End If
 
                     Catch ex As Exception
+                        ' The slot of the line that failed holds no whole point, so it is dropped.
+                        If Not Tr_data Is Nothing Then Me.r_max = Me.r_max - 1
+                        If Not sr Is Nothing Then sr.Close()
+                        MsgBox(ex.Message)
                     End Try
                 End If
                 If Me.OpenFileDialog6.FileName.ToLower.EndsWith("gpx") Then
