@@ -197,6 +197,11 @@ Partial Public Class Form1
         gr.DrawString(CStr(tot_lgt), C_Font1, Ext_Pen1, 55 * is_PDA_VGA, 156 * is_PDA_VGA)
         gr.DrawString(CStr(arrival_time), C_Font1, Ext_Pen1, 55 * is_PDA_VGA, 201 * is_PDA_VGA)
         Grey_panel_pic.Image = bitmap_offscreen_tc
+        gr.Dispose()
+        C_Font1.Dispose()
+        C_Font2.Dispose()
+        Ext_Pen1.Dispose()
+        Ext_Pen3.Dispose()
 
     End Sub
 
