@@ -111,6 +111,8 @@ Partial Public Class Form1
                                         Average_speed = GPS_Speed
                                         Track_length = 0
                                     Catch ex As Exception
+                                        ProgressBar2.Visible = False
+                                        MsgBox(ex.Message)
                                     End Try
                                 End If
                             End If
