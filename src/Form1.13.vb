@@ -111,6 +111,8 @@ Partial Public Class Form1
                                         Average_speed = GPS_Speed
                                         Track_length = 0
                                     Catch ex As Exception
+                                        ProgressBar2.Visible = False
+                                        MsgBox(ex.Message)
                                     End Try
                                 End If
                             End If
@@ -152,19 +154,20 @@ Partial Public Class Form1
                                 Dim bearing2 As Double = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon)) * Math.Cos(ToRadians(T_positions(t_max).lat)), Math.Cos(ToRadians(T_positions(t_max - 1).lat)) * Math.Sin(ToRadians(T_positions(t_max).lat)) - Math.Sin(ToRadians(T_positions(t_max - 1).lat)) * Math.Cos(ToRadians(T_positions(t_max).lat)) * Math.Cos(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon))) * 180 / Math.PI, 0)
 
                                 Dim distance As Double = GPS_Distance(T_positions(t_max - 2).lat, T_positions(t_max - 2).lon, T_positions(t_max - 1).lat, T_positions(t_max - 1).lon)
-                                If Unit = 1 Then
-                                    ' 3.2808399 is feet per metre, so with Unit = 1 the distance
+                                If Unit <> 0 Then
+                                    ' 3.2808399 is feet per metre, so with Unit 1 or 2 the distance
                                     ' becomes metres before the 25 test; for example 82.02 becomes
                                     ' 25.
                                     distance = distance / 3.2808399
                                 End If
                                 ' The middle point (t_max - 1) is dropped when the heading turns
-                                ' less than 15 degrees and the speed changes by less than 25, or
-                                ' when it lies within 25 of the point before it. The latest point
+                                ' less than 15 degrees (around the circle, so 179 and -179 are 2
+                                ' apart) and the speed changes by less than 25, or when it lies
+                                ' within 25 of the point before it. The latest point
                                 ' then moves into its slot and the new fix overwrites slot t_max,
                                 ' so t_max stays the same. Example: slots A,B,C with t_max = 3 and
                                 ' a new fix D; if B is redundant the buffer becomes A,C,D.
-                                If (Math.Abs(bearing1 - bearing2) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
+                                If (Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
                                     T_positions(t_max - 1) = T_positions(t_max)
                                 Else
                                     t_max = t_max + 1
@@ -191,10 +194,10 @@ Partial Public Class Form1
                                 Dim bearing2 As Double = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon)) * Math.Cos(ToRadians(T_positions(t_max).lat)), Math.Cos(ToRadians(T_positions(t_max - 1).lat)) * Math.Sin(ToRadians(T_positions(t_max).lat)) - Math.Sin(ToRadians(T_positions(t_max - 1).lat)) * Math.Cos(ToRadians(T_positions(t_max).lat)) * Math.Cos(ToRadians(T_positions(t_max - 1).lon - T_positions(t_max).lon))) * 180 / Math.PI, 0)
 
                                 Dim distance As Double = GPS_Distance(T_positions(t_max - 2).lat, T_positions(t_max - 2).lon, T_positions(t_max - 1).lat, T_positions(t_max - 1).lon)
-                                If Unit = 1 Then
+                                If Unit <> 0 Then
                                     distance = distance / 3.2808399
                                 End If
-                                If (Math.Abs(bearing1 - bearing2) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
+                                If (Math.Abs(Math.IEEERemainder(bearing1 - bearing2, 360)) < 15 And (Math.Abs(T_positions(t_max - 2).speed - T_positions(t_max - 1).speed) < 25)) Or distance < 25 Then
                                     T_positions(t_max - 1) = T_positions(t_max)
                                 Else
                                     t_max = t_max + 1

@@ -197,6 +197,11 @@ Partial Public Class Form1
         gr.DrawString(CStr(tot_lgt), C_Font1, Ext_Pen1, 55 * is_PDA_VGA, 156 * is_PDA_VGA)
         gr.DrawString(CStr(arrival_time), C_Font1, Ext_Pen1, 55 * is_PDA_VGA, 201 * is_PDA_VGA)
         Grey_panel_pic.Image = bitmap_offscreen_tc
+        gr.Dispose()
+        C_Font1.Dispose()
+        C_Font2.Dispose()
+        Ext_Pen1.Dispose()
+        Ext_Pen3.Dispose()
 
     End Sub
 
@@ -440,12 +445,13 @@ Partial Public Class Form1
             If Me.OpenFileDialog3.FileName.ToLower.EndsWith("trk") = True Then
                 track_loaded_as_auto = False
                 ' A malformed line ends the load, but points read before it stay in the track.
+                Dim sr As System.IO.StreamReader = Nothing
                 Try
-                    Dim sr As New System.IO.StreamReader(Me.OpenFileDialog3.FileName)
+                    sr = New System.IO.StreamReader(Me.OpenFileDialog3.FileName)
                     ' The first line is always skipped, and the second one too if the first
                     ' contains "GPS". "Auto" in that header marks the track so it is not offered
                     ' for simplification. In an empty file ReadLine returns Nothing and IndexOf
-                    ' throws, so nothing is loaded.
+                    ' throws, so nothing is loaded and the error is shown.
                     Tr_data = sr.ReadLine
                     If Tr_data.IndexOf("GPS") > -1 Then
                         If Tr_data.IndexOf("Auto") > -1 Then
@@ -495,7 +501,10 @@ Partial Public Class Form1
 
                     End If
                 Catch ex As Exception
-
+                    ' The slot of the line that failed holds no whole point, so it is dropped.
+                    If Not Tr_data Is Nothing Then Me.t_max = Me.t_max - 1
+                    If Not sr Is Nothing Then sr.Close()
+                    MsgBox(ex.Message)
                 End Try
 
 
@@ -551,8 +560,9 @@ Partial Public Class Form1
                 Me.Target_type = 0
                 If Me.OpenFileDialog6.FileName.ToLower.EndsWith("trk") = True Then
 
+                    Dim sr As System.IO.StreamReader = Nothing
                     Try
-                        Dim sr As New System.IO.StreamReader(Me.OpenFileDialog6.FileName)
+                        sr = New System.IO.StreamReader(Me.OpenFileDialog6.FileName)
                         Tr_data = sr.ReadLine
                         ' The header rule is the same as for tracks: the first line is always
                         ' skipped, and the second too if the first contains "GPS".
@@ -581,20 +591,21 @@ Partial Public Class Form1
 
                                     brng2 = Math.Round((brng2 * 180 / Math.PI), 0)
                                     x_dist = GPS_Distance(Me.R_positions(r_max - 2).lat, Me.R_positions(r_max - 2).lon, Me.R_positions(r_max - 1).lat, Me.R_positions(r_max - 1).lon)
-                                    If Unit = 1 Then
-                                        ' Under Unit 1 the distance comes back in feet. Dividing
-                                        ' by 3.2808399 brings it to meters before the 25
+                                    If Unit <> 0 Then
+                                        ' Under Units 1 and 2 the distance comes back in feet.
+                                        ' Dividing by 3.2808399 brings it to meters before the 25
                                         ' threshold, so 82 ft becomes about 25 m.
                                         x_dist = x_dist / 3.2808399
                                     End If
 
                                     ' Drop the middle point r_max-1 when the two legs meeting
-                                    ' there turn by less than 15 degrees and its speed differs
-                                    ' from the point before by less than 25, or when the leg into
+                                    ' there turn by less than 15 degrees (around the circle, so
+                                    ' 179 and -179 are 2 apart) and its speed differs from the
+                                    ' point before by less than 25, or when the leg into
                                     ' it is shorter than 25. Point r_max is copied over it and
                                     ' r_max is not advanced, so the incoming line is then stored
                                     ' in slot r_max.
-                                    If (Math.Abs(brng1 - brng2) < 15 And Math.Abs(Me.R_positions(r_max - 2).speed - Me.R_positions(r_max - 1).speed) < 25) Or x_dist < 25 Then
+                                    If (Math.Abs(Math.IEEERemainder(brng1 - brng2, 360)) < 15 And Math.Abs(Me.R_positions(r_max - 2).speed - Me.R_positions(r_max - 1).speed) < 25) Or x_dist < 25 Then
 
                                         Me.R_positions(r_max - 1) = Me.R_positions(r_max)
                                         ' Renaming keeps the numbered name in step with the slot
@@ -660,6 +671,10 @@ Partial Public Class Form1
                         End If
 
                     Catch ex As Exception
+                        ' The slot of the line that failed holds no whole point, so it is dropped.
+                        If Not Tr_data Is Nothing Then Me.r_max = Me.r_max - 1
+                        If Not sr Is Nothing Then sr.Close()
+                        MsgBox(ex.Message)
                     End Try
                 End If
                 If Me.OpenFileDialog6.FileName.ToLower.EndsWith("gpx") Then

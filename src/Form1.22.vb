@@ -204,8 +204,10 @@ Partial Public Class Form1
         Dim t_idx As Integer = -1
         Dim pos_wp As Integer
         Dim Save_pos As Route_data
-        For Each t_idx In lvic
-            pos_wp = Convert.ToInt32(ListView1.Items(t_idx).SubItems(0).Text)
+        ' From the lowest selected row up, so a point just moved down is not met again in the
+        ' next row and moved once more.
+        For t_idx = lvic.Count - 1 To 0 Step -1
+            pos_wp = Convert.ToInt32(ListView1.Items(lvic(t_idx)).SubItems(0).Text)
             ' The last point, r_max, cannot move further down.
             If pos_wp < r_max Then
                 Save_pos = R_positions(pos_wp + 1)
@@ -341,7 +343,7 @@ Partial Public Class Form1
     ''' with more than two points.
     ''' </summary>
     Sub Track_simplify()
-        'Removes track points on nearly straight stretches with similar speed, or closer than 25 (feet or meter)
+        'Removes track points on nearly straight stretches with similar speed, or closer than 25 meter
         Dim j As Integer, i As Integer = 1
         Dim Slope1, Slope2, distx As Double
         Dim do_all As Boolean
@@ -354,11 +356,11 @@ Partial Public Class Form1
                 Slope1 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon)) * Math.Cos(ToRadians(T_positions(i - 1).lat)), Math.Cos(ToRadians(T_positions(i - 2).lat)) * Math.Sin(ToRadians(T_positions(i - 1).lat)) - Math.Sin(ToRadians(T_positions(i - 2).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon))) * 180 / Math.PI, 0)
                 Slope2 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 1).lon - T_positions(i).lon)) * Math.Cos(ToRadians(T_positions(i).lat)), Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Sin(ToRadians(T_positions(i).lat)) - Math.Sin(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lon - T_positions(i).lon))) * 180 / Math.PI, 0)
                 distx = GPS_Distance(T_positions(i - 2).lat, T_positions(i - 2).lon, T_positions(i - 1).lat, T_positions(i - 1).lon)
-                If Unit = 1 Then distx = distx / 3.2808399
+                If Unit <> 0 Then distx = distx / 3.2808399
                 ' Point i-1 is dropped when the course bends less than 15 degrees and the speed
                 ' changes by less than 25. It is also dropped when it lies less than 25 from point
                 ' i-2.
-                If (Math.Abs(Slope1 - Slope2) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
+                If (Math.Abs(Math.IEEERemainder(Slope1 - Slope2, 360)) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
                     ' Shifting the tail down one place overwrites point i-1. i is not advanced, so
                     ' the point that moved into slot i is next compared with the same i-2.
                     For j = i To t_max
