@@ -155,10 +155,8 @@ Public Class RouteTests
             Assert.Equal({"Invalid coordinates. Please check the values entered.|Warning"}, shown)
             Assert.Equal(2, form.r_max)
 
-            ' Two adjacent points moved down at once keep their order and pass the third one. The
-            ' list takes one selection (ListView1_upload); Move down acts on every selected row.
+            ' Two adjacent points moved down at once keep their order and pass the third one.
             Add_route_point(form, "47", "31", "19", "3", "End")
-            form.ListView1.MultiSelect = True
             form.ListView1.Items(0).Selected = True : form.ListView1.Items(1).Selected = True
             form.MenuItem179.PerformClick()
             r = Field(form, "R_positions")
