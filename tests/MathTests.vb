@@ -112,7 +112,7 @@ Public Class MathTests
             Assert.InRange(Form1.Date_to_TS(Now) - Form1.Date_to_TS(Date.UtcNow), -2L, 0L)
             Dim text As String = Form1.TS_to_Date(ts, False)
             Assert.Equal("2006-07-13 15:38:35", text)
-            ' As the .trk and GPX readers take date text back, and as Form1.8.vb splits it.
+            ' As the .trk and GPX readers take date text back, and as Form1.MapOpenAndTap.vb splits it.
             Assert.Equal(ts, Form1.Date_to_TS(Convert.ToDateTime(text)))
             Dim local As String = Form1.TS_to_Date(ts, True)
             Assert.Equal(New Date(2006, 7, 13, 15, 38, 35, DateTimeKind.Utc).ToLocalTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), local.Substring(local.IndexOf(" ") + 1))

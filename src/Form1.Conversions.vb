@@ -30,7 +30,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' "yyyy-MM-dd HH:mm:ss" for a Date_to_TS value, in local time when to_local is True. The one
-    ''' space is where the date is split from the time (Form1.8.vb).
+    ''' space is where the date is split from the time (Form1.MapOpenAndTap.vb).
     ''' </summary>
     Public Shared Function TS_to_Date(ByVal ts As Long, ByVal to_local As Boolean) As String
         Dim d As Date = New Date(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc).AddSeconds(ts)
