@@ -7,7 +7,7 @@ Imports System.Linq
 Imports System.Reflection
 
 ''' <summary>
-''' The map jobs (20-27) and the map handlers of issue 6. Most tests use a 400 x 300 map at 100 px per
+''' Opening, calibrating, viewing and tapping maps. Most tests use a 400 x 300 map at 100 px per
 ''' degree of longitude and 400 of latitude, top-left 45.5N 9E, centred (cx -80, cy -69) in the 240 x 162 view.
 ''' </summary>
 Public Class MapTests
@@ -114,10 +114,10 @@ Public Class MapTests
         End Try
     End Sub
 
-#Region "Open and calibrate (jobs 20, 21)"
+#Region "Open and calibrate"
 
     <Fact>
-    Public Sub Job20_a_picture_with_its_gmi_opens_calibrated_and_centred_on_the_map_screen()
+    Public Sub A_picture_with_its_gmi_opens_calibrated_and_centred_on_the_map_screen()
         WithMap(
             Sub(form, map)
                 Assert.True(form.Map_Base.Visible)
@@ -158,7 +158,7 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job20_a_gtm_map_is_shown_through_the_window_of_its_picture_around_the_centre()
+    Public Sub A_gtm_map_is_shown_through_the_window_of_its_picture_around_the_centre()
         ' Header: its length, then the ten calibration lines; the picture follows. Left half red, right blue.
         Dim file As String = TempFile(".gtm")
         Dim header As String = vbLf & String.Join(vbLf, {"100", "200", "300", "600", "10.0", "45.0", "12.0", "44.0", "600", "800"}) & vbLf
@@ -185,7 +185,7 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job21_two_tapped_reference_points_calibrate_the_map_and_are_kept_in_its_gmi()
+    Public Sub Two_tapped_reference_points_calibrate_the_map_and_are_kept_in_its_gmi()
         Dim map As String = NewMap(400, 300, Color.Green)
         Try
             Using form As Form1 = Ui.Start()
@@ -211,10 +211,10 @@ Public Class MapTests
 
 #End Region
 
-#Region "Map view (job 22, issue 6)"
+#Region "Map view"
 
     <Fact>
-    Public Sub Job22_zoom_and_resize_keep_the_centre_and_an_arrow_key_pans_50_pixels()
+    Public Sub Zoom_and_resize_keep_the_centre_and_an_arrow_key_pans_50_pixels()
         WithMap(
             Sub(form, map)
                 Click(form.Map_Zoom_in)
@@ -303,10 +303,10 @@ Public Class MapTests
 
 #End Region
 
-#Region "Map folder and blank map (jobs 23, 24)"
+#Region "Map folder and blank map"
 
     <Fact>
-    Public Sub Job23_the_map_of_the_chosen_folder_is_loaded_when_the_position_moves_onto_it()
+    Public Sub The_map_of_the_chosen_folder_is_loaded_when_the_position_moves_onto_it()
         Dim folder As String = TempFile(".maps") ' a dot in the folder name
         Try
             WithMap(
@@ -348,7 +348,7 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job24_the_blank_map_is_a_white_canvas_that_turns_heading_up_and_gives_the_map_back()
+    Public Sub The_blank_map_is_a_white_canvas_that_turns_heading_up_and_gives_the_map_back()
         WithMap(
             Sub(form, map)
                 form.MenuItem111.PerformClick()
@@ -417,10 +417,10 @@ Public Class MapTests
 
 #End Region
 
-#Region "Online maps (job 25, issues 6 and 7)"
+#Region "Online maps"
 
     <Fact>
-    Public Sub Job25_a_position_outside_the_map_downloads_a_map_calibrated_to_the_requested_area()
+    Public Sub A_position_outside_the_map_downloads_a_map_calibrated_to_the_requested_area()
         WithMapServer(
             Sub(form)
                 Fix(form, 47, 19)
@@ -458,7 +458,7 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job25_a_reply_that_is_not_a_picture_switches_online_maps_off()
+    Public Sub A_reply_that_is_not_a_picture_switches_online_maps_off()
         WithMapServer(
             Sub(form)
                 ' So far south the height asked for is 500 + 60 + (-40 - 30) * 9 = -70: the server answers in text.
@@ -498,10 +498,10 @@ Public Class MapTests
 
 #End Region
 
-#Region "Taps and measuring (jobs 26, 27)"
+#Region "Taps and measuring"
 
     <Fact>
-    Public Sub Job26_a_tap_on_a_waypoint_names_it_and_a_tap_beside_it_takes_that_place()
+    Public Sub A_tap_on_a_waypoint_names_it_and_a_tap_beside_it_takes_that_place()
         WithMap(
             Sub(form, map)
                 Dim marks() As Position_data = Field(form, "M_positions")
@@ -523,7 +523,7 @@ Public Class MapTests
     End Sub
 
     <Fact>
-    Public Sub Job27_drags_in_measure_mode_add_up_until_the_GPS_mode_resets_them()
+    Public Sub Drags_in_measure_mode_add_up_until_the_GPS_mode_resets_them()
         WithMap(
             Sub(form, map)
                 Dim drag = Sub(x As Integer, y As Integer, x2 As Integer, y2 As Integer)

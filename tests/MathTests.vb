@@ -3,7 +3,7 @@ Imports System.Linq
 Imports System.Reflection
 Imports System.Threading
 
-''' <summary>Rules of issue 3's members, checked through the first-commit code that relies on them.</summary>
+''' <summary>Rules of the shared helpers (coordinates, distances, time stamps, map rotation), checked through the form's code that relies on them.</summary>
 Public Class MathTests
 
     <Fact>

@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports System.IO
 
 ''' <summary>
-''' Tracks and routes as the user handles them (jobs 14-18): loading a track and simplifying it,
+''' Tracks and routes as the user handles them: loading a track and simplifying it,
 ''' the route and track computer pages, building and editing a route, loading a route and saving
 ''' it, through the menus, buttons and file dialogs of the running form.
 ''' </summary>

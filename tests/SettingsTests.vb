@@ -44,7 +44,7 @@ Public Class SettingsTests
         Invoke(form, "Timer1_Tick", Nothing, EventArgs.Empty)
     End Sub
 
-#Region "Job 1: start and restore settings"
+#Region "Start and restore settings"
 
     <Fact>
     Public Sub Start_restores_the_saved_settings_and_waypoint_types()
@@ -96,7 +96,7 @@ Public Class SettingsTests
 
 #End Region
 
-#Region "Job 31: partners"
+#Region "Partners"
 
     <Fact>
     Public Sub Partners_held_in_P_positions_are_listed_and_shown_with_speed_and_heading()
@@ -128,7 +128,7 @@ Public Class SettingsTests
 
 #End Region
 
-#Region "Job 32: units, coordinate format, averaging"
+#Region "Units, coordinate format, averaging"
 
     <Fact>
     Public Sub Each_coordinate_format_rewrites_the_target_boxes_and_the_position_screen_shown()
@@ -213,7 +213,7 @@ Public Class SettingsTests
 
 #End Region
 
-#Region "Job 33: language"
+#Region "Language"
 
     <Fact>
     Public Sub Danish_reloads_the_texts_and_keeps_no_fix_meaning_no_fix()
@@ -240,7 +240,7 @@ Public Class SettingsTests
 
 #End Region
 
-#Region "Job 34: help and About"
+#Region "Help and About"
 
     <Fact>
     Public Sub About_shows_the_registration_state_and_a_tap_returns_to_the_main_screen()

@@ -2,8 +2,8 @@ Imports System.IO
 Imports System.Reflection
 
 ''' <summary>
-''' Own waypoints, the point lists and geocaches (jobs 6, 7, 8, 10, 11, 12) and the list handlers
-''' of issue 6, driven as a user does. mypos.gpx beside the program is put back as it was.
+''' Own waypoints, the point lists, geocaches and the list handlers, driven as a user does.
+''' mypos.gpx beside the program is put back as it was.
 ''' </summary>
 Public Class WaypointTests
 
@@ -94,10 +94,10 @@ Public Class WaypointTests
 
 #End Region
 
-#Region "Jobs"
+#Region "Waypoints and geocaches"
 
     <Fact>
-    Public Sub Job6_a_typed_waypoint_is_added_after_the_stored_ones_edited_and_deleted_and_kept_in_mypos_gpx()
+    Public Sub A_typed_waypoint_is_added_after_the_stored_ones_edited_and_deleted_and_kept_in_mypos_gpx()
         WithMyPos(Gpx(Home),
             Sub(form)
                 form.MenuItem31.PerformClick()
@@ -144,7 +144,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job6_a_waypoint_added_at_a_tapped_map_point_takes_its_coordinates()
+    Public Sub A_waypoint_added_at_a_tapped_map_point_takes_its_coordinates()
         WithMyPos(Nothing,
             Sub(form)
                 form.MenuItem111.PerformClick()
@@ -163,7 +163,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job7_the_waypoint_list_shows_a_points_details_and_back_returns_to_it()
+    Public Sub The_waypoint_list_shows_a_points_details_and_back_returns_to_it()
         WithMyPos(Gpx(Home, Hotel),
             Sub(form)
                 LoadGeocaches(form, ".gpx", Gpx(Cache))
@@ -185,7 +185,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job8_locate_from_the_map_centres_the_map_on_the_chosen_point()
+    Public Sub Locate_from_the_map_centres_the_map_on_the_chosen_point()
         WithMyPos(Gpx(Home, Hotel),
             Sub(form)
                 form.MenuItem111.PerformClick()
@@ -203,7 +203,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job10_geocaches_load_from_gpx_with_the_own_waypoints_and_a_loc_file_replaces_them()
+    Public Sub Geocaches_load_from_gpx_with_the_own_waypoints_and_a_loc_file_replaces_them()
         WithMyPos(Gpx(Home),
             Sub(form)
                 LoadGeocaches(form, ".gpx", Gpx(Cache))
@@ -223,7 +223,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job11_imported_waypoints_follow_the_stored_ones_and_are_saved()
+    Public Sub Imported_waypoints_follow_the_stored_ones_and_are_saved()
         Dim file As String = TempFile(".gpx")
         IO.File.WriteAllText(file, Gpx(Hotel, "<wpt lat=""-33.25"" lon=""151.125""><name><![CDATA[Bar & Grill]]></name><time>1152805115</time></wpt>"))
         Try
@@ -248,7 +248,7 @@ Public Class WaypointTests
     End Sub
 
     <Fact>
-    Public Sub Job12_a_listed_geocache_is_copied_into_the_own_waypoints_and_onto_the_route()
+    Public Sub A_listed_geocache_is_copied_into_the_own_waypoints_and_onto_the_route()
         WithMyPos(Nothing,
             Sub(form)
                 LoadGeocaches(form, ".gpx", Gpx(Cache))
@@ -271,7 +271,7 @@ Public Class WaypointTests
 
 #End Region
 
-#Region "List handlers (issue 6)"
+#Region "List handlers"
 
     <Fact>
     Public Sub The_type_filter_shows_only_the_waypoints_of_that_type()
