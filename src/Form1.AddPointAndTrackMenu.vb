@@ -365,7 +365,7 @@ Partial Public Class Form1
                 If Map_Base.Visible = True Then
                     Display_Map()
                 End If
-                If Label14.Text = Language(ERROR_NOT_SUPPORTED) & " " & Language(200) Then Display_tc()
+                If Label14.Text = Language(50) & " " & Language(200) Then Display_tc()
             End If
         End If
     End Sub

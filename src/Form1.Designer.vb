@@ -20,8 +20,8 @@ Partial Class Form1
         ReDim T_positions(Track_dim_max)
         R_dim_max = 100
         ReDim R_positions(R_dim_max)
-        ' Form1_Load and ComboBox2 walk the icon types from 0 to ERROR_NOT_SUPPORTED (50).
-        ReDim Icon_type(ERROR_NOT_SUPPORTED)
+        ' Form1_Load and ComboBox2 walk the icon types from 0 to 50.
+        ReDim Icon_type(50)
         ' Five queued sentences of each kind, indexes 0 to 4.
         ReDim GPRMC_Sentence(4)
         ReDim GPGGA_Sentence(4)

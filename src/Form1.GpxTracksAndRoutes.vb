@@ -337,10 +337,10 @@ Partial Public Class Form1
         If active_wp_type = 0 Then
             ComboBox3.Items.Clear()
             ComboBox3.Items.Insert(0, Language(212))
-            ' ERROR_NOT_SUPPORTED is used only as the loop bound, so Icon_type needs at least 51
+            ' The loop runs to 50, so Icon_type needs at least 51
             ' entries. Insert at i + 1 requires every earlier entry to be non-empty; empty entries
             ' may appear only after all filled ones, otherwise Insert throws.
-            For i As Byte = 0 To ERROR_NOT_SUPPORTED
+            For i As Byte = 0 To 50
                 If Icon_type(i) <> "" Then ComboBox3.Items.Insert(i + 1, Icon_type(i))
             Next
 

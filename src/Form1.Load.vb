@@ -159,7 +159,7 @@ Partial Public Class Form1
         End Try
         ' Each type is inserted at its own index. ComboBox4 stays aligned with Icon_type only
         ' while the non-empty entries run on from 0 without gaps.
-        For default_icon_type = 0 To ERROR_NOT_SUPPORTED
+        For default_icon_type = 0 To 50
             If Icon_type(default_icon_type) <> "" Then
                 ComboBox4.Items.Insert(default_icon_type, Icon_type(default_icon_type))
             End If

@@ -132,10 +132,10 @@ Partial Public Class Form1
                     device.Clear(Color.White)
                     ' Mod binds tighter than +, so the grid is shifted by cx Mod width. Running
                     ' from -width to 2 × width keeps lines across the whole view for any offset.
-                    For x = -Map_Base.Width To Map_Base.Width * 2 Step ERROR_NOT_SUPPORTED
+                    For x = -Map_Base.Width To Map_Base.Width * 2 Step 50
                         device.DrawLine(bla_pen_wide, x + cx Mod Map_Base.Width, 0, x + cx Mod Map_Base.Width, Map_Base.Height)
                     Next
-                    For y = -Map_Base.Height To Map_Base.Height * 2 Step ERROR_NOT_SUPPORTED
+                    For y = -Map_Base.Height To Map_Base.Height * 2 Step 50
                         device.DrawLine(bla_pen_wide, 0, y + cy Mod Map_Base.Height, Map_Base.Width, y + cy Mod Map_Base.Height)
                     Next
 
@@ -402,7 +402,7 @@ Partial Public Class Form1
             Label25.Visible = True
             Label27.Visible = True
 
-            For i2 = 0 To ERROR_NOT_SUPPORTED
+            For i2 = 0 To 50
                 ' Empty icon names never match. If no name matches, ComboBox4 keeps its previous
                 ' selection.
                 If retrieve_type = Icon_type(i2) And Icon_type(i2) <> "" Then ComboBox4.SelectedIndex = i2

@@ -460,11 +460,11 @@ Partial Public Class Form1
 
             ' ROUTE 
             If Map_calibrated = True And r_max > 1 And Show_route = 1 Then
-                ' Routes with r_max below ERROR_NOT_SUPPORTED get an arrow candidate at every
+                ' Routes with r_max below 50 get an arrow candidate at every
                 ' point. Longer routes space candidates by scale and length. For example, a 500 m
                 ' bar and r_max 200 give 500 × 200 / 50000 = 2. Non-metric units are divided by
                 ' 3.2808399, the number of feet in a metre.
-                If r_max < ERROR_NOT_SUPPORTED Then
+                If r_max < 50 Then
                     route_arrow_stp = 1
                 Else
                     If Unit = 0 Then

@@ -239,8 +239,7 @@ Partial Public Class Form1
                     Else
                         Track_buff_status = 1
                         MsgBox(Language(120), MsgBoxStyle.Exclamation, Language(121))
-                        ' The constant 122 is used here as a Language index.
-                        MsgBox(Language(ERROR_INSUFFICIENT_BUFFER), MsgBoxStyle.Exclamation, Language(121))
+                        MsgBox(Language(122), MsgBoxStyle.Exclamation, Language(121))
                     End If
                 End If
             End If
