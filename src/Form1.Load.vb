@@ -118,8 +118,8 @@ Partial Public Class Form1
         'Populating the TreeView when the form is loaded        
         Dim tmpWMTreeNode As New TreeNode
         Try
-            tmpWMTreeNode.ImageIndex = 1 '"closed_folder.bmp"
-            tmpWMTreeNode.SelectedImageIndex = 0 '"root.bmp"
+            tmpWMTreeNode.ImageIndex = icoClose '"closed_folder.bmp"
+            tmpWMTreeNode.SelectedImageIndex = icoOpen '"root.bmp"
 
             tmpWMTreeNode.Text = "\"
             'Adding the WM node to the TreeView           

@@ -328,7 +328,7 @@ Partial Public Class Form1
             Me.BRate = "4800"
 
             Me.MenuItem18.Checked = True
-            MsgBox(Language(235) & px.ToString & ".", 64, Language(236))
+            MsgBox(Language(235) & px.ToString & ".", MsgBoxStyle.Information, Language(236))
         Else
 
             ' px runs from 1 to 10, so the bar reaches 100 after the tenth port fails.
@@ -339,7 +339,7 @@ Partial Public Class Form1
             If px = 11 Then
                 Me.ProgressBar2.Visible = False
                 GPS_StopRead()
-                MsgBox(Language(237), 64, Language(238))
+                MsgBox(Language(237), MsgBoxStyle.Information, Language(238))
                 Me.MenuItem9.Checked = True
                 Me.MenuItem10.Checked = False
 
@@ -521,12 +521,11 @@ Partial Public Class Form1
                 End If
             End If
             ' Simplification is offered only for more than two points, a track not marked Auto,
-            ' and a Tr_interval of 0. MsgBox style 36 is Yes/No with a question icon, and 6 is
-            ' Yes.
+            ' and a Tr_interval of 0.
             If t_max > 2 And Not Me.track_loaded_as_auto And Me.Tr_interval = 0 Then
                 Dim simpl_track As MsgBoxResult
-                simpl_track = MsgBox(Language(225), 36, Language(115))
-                If simpl_track = 6 Then
+                simpl_track = MsgBox(Language(225), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Language(115))
+                If simpl_track = MsgBoxResult.Yes Then
                     Track_simplify()
                 End If
 
@@ -551,10 +550,10 @@ Partial Public Class Form1
         If Me.OpenFileDialog6.ShowDialog() = DialogResult.OK Then
 
 
-            Dim result_ok As MsgBoxResult
+            Dim answer As MsgBoxResult
             ' Answering Yes discards the current route and its navigation target before loading.
-            result_ok = MsgBox(Language(221), 36, Language(115))
-            If result_ok = 6 Then
+            answer = MsgBox(Language(221), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Language(115))
+            If answer = MsgBoxResult.Yes Then
 
                 Me.r_max = 0
                 Me.Target_type = 0

@@ -195,7 +195,7 @@ Partial Public Class Form1
                 ' keep the rejected values. isTarget and the display are left unchanged: the entry
                 ' stays open, also when it was opened from the main screen (Menu_invoke).
                 If (Target_Lat > 90 Or Target_Lat < -90 Or Target_Lon > 180 Or Target_Lon < -180) Then
-                    MsgBox(Language(101), 48, Language(102))
+                    MsgBox(Language(101), MsgBoxStyle.Exclamation, Language(102))
                     Exit Sub
                 Else
                     Hide_All(True)
@@ -222,7 +222,7 @@ Partial Public Class Form1
                 If Calc_Lon_1 < 0 Or Lon_minus_sign Then CSet1_lon = -1 * CSet1_lon
 
                 If (CSet1_lat > 90 Or CSet1_lat < -90 Or CSet1_lon > 180 Or CSet1_lon < -180) Then
-                    MsgBox(Language(101), 48, Language(102))
+                    MsgBox(Language(101), MsgBoxStyle.Exclamation, Language(102))
 
                 Else
 
@@ -241,8 +241,8 @@ Partial Public Class Form1
                     Display_map_frame()
                     If Map_calibrated = False Then
 
-                        MsgBox(Language(103), 64, Language(104))
-                    Else : MsgBox(Language(105), 64, Language(104))
+                        MsgBox(Language(103), MsgBoxStyle.Information, Language(104))
+                    Else : MsgBox(Language(105), MsgBoxStyle.Information, Language(104))
                         ' Only point 1 rescans the root directory before drawing. Point 2 draws
                         ' straight away.
                         ProcessDirectory("/")
@@ -269,7 +269,7 @@ Partial Public Class Form1
                 If Calc_Lon_1 < 0 Or Lon_minus_sign Then CSet2_lon = -1 * CSet2_lon
 
                 If (CSet2_lat > 90 Or CSet2_lat < -90 Or CSet2_lon > 180 Or CSet2_lon < -180) Then
-                    MsgBox(Language(101), 48, Language(102))
+                    MsgBox(Language(101), MsgBoxStyle.Exclamation, Language(102))
 
                 Else
 
@@ -286,8 +286,8 @@ Partial Public Class Form1
                     Map_Base.Visible = True
                     Display_map_frame()
                     If Map_calibrated = False Then
-                        MsgBox(Language(106), 64, Language(104))
-                    Else : MsgBox(Language(105), 64, Language(104))
+                        MsgBox(Language(106), MsgBoxStyle.Information, Language(104))
+                    Else : MsgBox(Language(105), MsgBoxStyle.Information, Language(104))
                         Display_Map()
                     End If
                     If Datum_f = 0 Then
@@ -340,7 +340,7 @@ Partial Public Class Form1
 
         Catch ex As Exception
             ' A non-numeric entry shows the same message as an out-of-range one.
-            MsgBox(Language(101), 48, Language(102))
+            MsgBox(Language(101), MsgBoxStyle.Exclamation, Language(102))
         End Try
 
     End Sub
@@ -517,7 +517,7 @@ Partial Public Class Form1
             Display_Target()
             If GPS_Active = False Then GPS_StartRead()
             Timer1.Enabled = True
-        Else : MsgBox(Language(108), 48, Language(102))
+        Else : MsgBox(Language(108), MsgBoxStyle.Exclamation, Language(102))
         End If
     End Sub
     ''' <summary>

@@ -138,8 +138,7 @@ Partial Public Class Form1
                 Actual_lat = Map_lat_ref - (0 - cy) / Pix_y_2_Lat
                 Actual_lon = (0 - cx) / Pix_x_2_Lon + Map_lon_ref
                 Select Case e.KeyCode
-                    ' 38 up, 40 down, 39 right, 37 left, 13 Enter.
-                    Case 38
+                    Case Keys.Up
                         If Actual_lat <= 90 Then
                             ' The difference between the de-rotated centre and a point 50 screen
                             ' pixels away gives the map shift for a 50-pixel pan at the current
@@ -148,48 +147,48 @@ Partial Public Class Form1
                             cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2 - 50)
                             Display_Map()
                         End If
-                    Case 40
+                    Case Keys.Down
                         If Actual_lat >= -90 Then
                             cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2 + 50)
                             cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2 + 50)
                             Display_Map()
                         End If
-                    Case 39
+                    Case Keys.Right
                         If Actual_lon <= 180 Then
                             cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2 + 50, Map_Base.Height / 2)
                             cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2 + 50, Map_Base.Height / 2)
                             Display_Map()
                         End If
-                    Case 37
+                    Case Keys.Left
                         If Actual_lon >= -180 Then
                             cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2 - 50, Map_Base.Height / 2)
                             cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2 - 50, Map_Base.Height / 2)
                             Display_Map()
                         End If
-                    Case 13
+                    Case Keys.Enter
                         ' Enter starts Timer9 unless the last key action was a zoom out.
                         If Not was_key_zoom_out Then Timer9.Enabled = True
                 End Select
             Else
                 ' Uncalibrated maps pan without bounds.
                 Select Case e.KeyCode
-                    Case 38
+                    Case Keys.Up
                         cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2 - 50)
                         cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2 - 50)
                         Display_Map()
-                    Case 40
+                    Case Keys.Down
                         cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2 + 50)
                         cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2 + 50)
                         Display_Map()
-                    Case 39
+                    Case Keys.Right
                         cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2 + 50, Map_Base.Height / 2)
                         cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2 + 50, Map_Base.Height / 2)
                         Display_Map()
-                    Case 37
+                    Case Keys.Left
                         cx = cx + De_Rotated_x(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_x(Map_Base.Width / 2 - 50, Map_Base.Height / 2)
                         cy = cy + De_Rotated_y(Map_Base.Width / 2, Map_Base.Height / 2) - De_Rotated_y(Map_Base.Width / 2 - 50, Map_Base.Height / 2)
                         Display_Map()
-                    Case 13
+                    Case Keys.Enter
                         If Not was_key_zoom_out Then Timer9.Enabled = True
                 End Select
             End If
