@@ -16,11 +16,6 @@ Partial Public Class Form1
     Public m_index As Integer 'Index of location to modify in GUI calls
     Public track_loaded_as_auto As Boolean 'Was the track loaded as automatic track? True = automatic
 
-
-    '2. Initializatom files for track positions; Track display windows;
-
-    '1. Common API constants...
-
 #Region " Windows Form Designer generated code "
 
     Friend WithEvents MenuItem77 As System.Windows.Forms.MenuItem
