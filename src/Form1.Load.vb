@@ -369,7 +369,7 @@ Partial Public Class Form1
 
         ' In Format, "/" is the culture's date separator, so Start_time may contain another
         ' character.
-        Start_time = Format(System.DateTime.UtcNow, "yyyy/MM/dd HH:mm:ss").ToString()
+        Start_time = Format(System.DateTime.UtcNow, "yyyy/MM/dd HH:mm:ss")
         GPS_UTC = System.DateTime.UtcNow
 
         'Clear Sentence buffers

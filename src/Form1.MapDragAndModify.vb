@@ -84,7 +84,7 @@ Partial Public Class Form1
                         device.DrawString(Language(170) & ": " & Dist_track_save.ToString & " ft", fnt, Brush, myRect)
                     End If
                 End If
-                Map_Base.Image = CType(map_offscreen, Bitmap)
+                Map_Base.Image = map_offscreen
                 thick_pen.Dispose() : lin_brush.Dispose() : fnt.Dispose() : Brush.Dispose()
                 ' The next segment starts where this one ended; this only happens while capturing.
                 oldX = xi
@@ -161,13 +161,13 @@ Partial Public Class Form1
 
 
                     device.DrawRectangle(bla_pen, 0, 0, Map_Base.Size.Width - 1, Map_Base.Size.Height - 1)
-                    Map_Base.Image = CType(map_offscreen, Bitmap)
+                    Map_Base.Image = map_offscreen
                     device.Dispose() : whi_pen.Dispose() : bla_pen.Dispose() : bla_pen_wide.Dispose() : img_attr.Dispose()
                 End If
                 ' The anchor only moves when the pan is accepted. After a refused move, the next
                 ' delta is still measured from the last accepted point.
-                oldX = CInt(e.X)
-                oldY = CInt(e.Y)
+                oldX = e.X
+                oldY = e.Y
             End If
         End If
     End Sub
@@ -245,7 +245,7 @@ Partial Public Class Form1
             g_sub.FillEllipse(lin_brush, x - 2, y - 2, 4, 4)
             g_sub.FillEllipse(blue_brush, x - 1, y - 1, 2, 2)
 
-            Map_Base.Image = CType(map_offscreen, Bitmap)
+            Map_Base.Image = map_offscreen
             g_sub.Dispose() : thick_pen.Dispose() : lin_brush.Dispose() : fnt.Dispose() : Brush.Dispose() : blue_brush.Dispose()
             ' One measurement per menu choice: the mode goes back to 1 and MenuItem98 must set 2
             ' again.
@@ -349,7 +349,7 @@ Partial Public Class Form1
                     Elev_mod = T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).alt
                     ' Track points have no name of their own, so one is built from a label and the
                     ' row index.
-                    cname = Language(171) & " (" & ListView1.Items(index).SubItems(0).Text.ToString & ")"
+                    cname = Language(171) & " (" & ListView1.Items(index).SubItems(0).Text & ")"
                     Label4.Text = Language(207) & ":"
                     Label25.Text = Language(168) & ":"
                     Label27.Text = Language(213) & ":"

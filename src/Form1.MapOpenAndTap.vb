@@ -292,7 +292,7 @@ Partial Public Class Form1
                 ' Ground distance spanned by a fixed screen offset; 1/Pix_* is degrees per pixel,
                 ' so the offsets are about 27 pixels (0.707*50/1.3) in latitude and 35 pixels
                 ' (0.707*50) in longitude.
-                d = Abs(CDbl(GPS_Distance(1 / Pix_y_2_Lat, 1 / Pix_x_2_Lon, Sqrt(2) / 2 * 50.0 / 1.3 * (1 / Pix_y_2_Lat), Sqrt(2) / 2 * 50 * (1 / Pix_x_2_Lon))))
+                d = Abs(GPS_Distance(1 / Pix_y_2_Lat, 1 / Pix_x_2_Lon, Sqrt(2) / 2 * 50.0 / 1.3 * (1 / Pix_y_2_Lat), Sqrt(2) / 2 * 50 * (1 / Pix_x_2_Lon)))
                 If Unit = 0 Then
                     a = CLng(d)
                 Else
@@ -423,8 +423,8 @@ Partial Public Class Form1
                 If Unit = 0 Then
                     ' The formatted timestamp is split at its first space: the date part goes on
                     ' one line and the rest on the next.
-                    MeMenuItem1.Text = TS_to_Date(T_positions(trpb).rec_date, True).ToString.Substring(0, TS_to_Date(T_positions(trpb).rec_date, True).ToString.IndexOf(" "))
-                    MeMenuItem2.Text = TS_to_Date(T_positions(trpb).rec_date, True).ToString.Substring(TS_to_Date(T_positions(trpb).rec_date, True).ToString.IndexOf(" ") + 1)
+                    MeMenuItem1.Text = TS_to_Date(T_positions(trpb).rec_date, True).Substring(0, TS_to_Date(T_positions(trpb).rec_date, True).IndexOf(" "))
+                    MeMenuItem2.Text = TS_to_Date(T_positions(trpb).rec_date, True).Substring(TS_to_Date(T_positions(trpb).rec_date, True).IndexOf(" ") + 1)
                     Map_label.Text = Math.Round(T_positions(trpb).speed, 2).ToString & " km/h"
                     Map_label2.Text = Math.Round(T_positions(trpb).alt, 2).ToString & " m"
                 Else
@@ -449,8 +449,8 @@ Partial Public Class Form1
             Else
                 ' With no hit, the tap is inverted back to coordinates: lat = ref - (y - cy) /
                 ' px-per-deg.
-                Map_target_lat = Map_lat_ref - ((CLng(Tap_y) - cy) / Pix_y_2_Lat)
-                Map_target_lon = (CLng(Tap_x) - cx) / Pix_x_2_Lon + Map_lon_ref
+                Map_target_lat = Map_lat_ref - ((Tap_y - cy) / Pix_y_2_Lat)
+                Map_target_lon = (Tap_x - cx) / Pix_x_2_Lon + Map_lon_ref
                 Map_target_label = Language(107)
                 Map_target_type = 0
                 Dim campo_trovato As Boolean = False
@@ -460,8 +460,8 @@ Partial Public Class Form1
                 ' -1 means no other map is offered for loading.
                 Man_load_map = -1
                 Dim latk, lonk As Double
-                latk = Map_lat_ref - ((CLng(Tap_y) - cy) / Pix_y_2_Lat)
-                lonk = (CLng(Tap_x) - cx) / Pix_x_2_Lon + Map_lon_ref
+                latk = Map_lat_ref - ((Tap_y - cy) / Pix_y_2_Lat)
+                lonk = (Tap_x - cx) / Pix_x_2_Lon + Map_lon_ref
                 ' Looks for another map file that covers the tapped point. The largest scale wins;
                 ' on a tie the first found is kept. Scale2 starts at 0, so a map is only picked if
                 ' its scale is positive and above Pix_x_2_Lon/2.

@@ -467,7 +467,7 @@ Partial Public Class Form1
                             ' reset, and fill slots 1..t_max. When the array is full, its upper
                             ' bound grows by one.
                             If Me.t_max = Me.Track_dim_max - 1 Then
-                                ReDim Preserve Me.T_positions(CInt(Me.Track_dim_max + 1))
+                                ReDim Preserve Me.T_positions(Me.Track_dim_max + 1)
                                 Me.Track_dim_max = Me.Track_dim_max + 1
                             End If
                             Me.t_max = Me.t_max + 1
@@ -612,7 +612,7 @@ Partial Public Class Form1
                                         Me.R_positions(r_max - 1).name = Language(171) & " (" + (r_max - 1).ToString + ")"
                                     Else
                                         If Me.r_max = Me.R_dim_max - 1 Then
-                                            ReDim Preserve Me.R_positions(CInt(Me.R_dim_max + 1))
+                                            ReDim Preserve Me.R_positions(Me.R_dim_max + 1)
                                             Me.R_dim_max = Me.R_dim_max + 1
 
 
@@ -625,7 +625,7 @@ Partial Public Class Form1
                                 Else
 
                                     If Me.r_max = Me.R_dim_max - 1 Then
-                                        ReDim Preserve Me.R_positions(CInt(Me.R_dim_max + 1))
+                                        ReDim Preserve Me.R_positions(Me.R_dim_max + 1)
                                         Me.R_dim_max = Me.R_dim_max + 1
 
 

@@ -52,7 +52,7 @@ Partial Public Class Form1
                     alt_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).alt
                     ' Track points carry no name, so one is built from Language(171) and the track
                     ' index.
-                    name_wp = Language(171) & " (" & ListView1.Items(t_idx).SubItems(0).Text.ToString & ")"
+                    name_wp = Language(171) & " (" & ListView1.Items(t_idx).SubItems(0).Text & ")"
                     speed_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).speed
                     dest_time = TS_to_Date(T_positions(ListView1.Items(t_idx).SubItems(0).Text).rec_date, True)
                 Case 4
@@ -133,7 +133,7 @@ Partial Public Class Form1
                     lat_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).lat
                     lon_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).lon
                     alt_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).alt
-                    name_wp = Language(171) & " (" & ListView1.Items(t_idx).SubItems(0).Text.ToString & ")"
+                    name_wp = Language(171) & " (" & ListView1.Items(t_idx).SubItems(0).Text & ")"
                     speed_wp = T_positions(ListView1.Items(t_idx).SubItems(0).Text).speed
                     dest_time = TS_to_Date(T_positions(ListView1.Items(t_idx).SubItems(0).Text).rec_date, True)
                 Case 4

@@ -381,7 +381,7 @@ Partial Public Class Form1
                     alt = T_positions(CInt(ListView1.Items(item).SubItems(0).Text)).alt
                     ' Track points have no name, so the label is built from Language(171) and the
                     ' array index.
-                    item_name = Language(171) & " (" & ListView1.Items(item).SubItems(0).Text.ToString & ")"
+                    item_name = Language(171) & " (" & ListView1.Items(item).SubItems(0).Text & ")"
                     Label4.Text = Language(207) & ":"
                     Label25.Text = Language(168) & ":" 'Speed
                     Label27.Text = Language(213) & ":" 'End time

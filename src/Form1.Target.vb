@@ -167,7 +167,7 @@ Partial Public Class Form1
                         Case 3
                             ' Standard points have no array, so the name is built from the generic
                             ' label plus the index.
-                            Curr_Item = Language(171) & " (" & ListView1.Items(Cursor).SubItems(0).Text.ToString & ")" ' standard point
+                            Curr_Item = Language(171) & " (" & ListView1.Items(Cursor).SubItems(0).Text & ")" ' standard point
                             Target_type = 0 'standard
                         Case 4
                             Curr_Item = R_positions(ListView1.Items(Cursor).SubItems(0).Text).name

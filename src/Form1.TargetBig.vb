@@ -18,9 +18,9 @@ Partial Public Class Form1
         End If
         bitmap_offscreen_target = New Bitmap(Bitmap_original_target_big)
         Dim g As Graphics = System.Drawing.Graphics.FromImage(bitmap_offscreen_target)
-        Dim l_font1 As New System.Drawing.Font(FontFamily.GenericSansSerif, CSng(14), FontStyle.Bold)
-        Dim l_font2 As New System.Drawing.Font(FontFamily.GenericSansSerif, CSng(14), FontStyle.Regular)
-        Dim l_font3 As New System.Drawing.Font(FontFamily.GenericSansSerif, CSng(7), FontStyle.Bold)
+        Dim l_font1 As New System.Drawing.Font(FontFamily.GenericSansSerif, 14, FontStyle.Bold)
+        Dim l_font2 As New System.Drawing.Font(FontFamily.GenericSansSerif, 14, FontStyle.Regular)
+        Dim l_font3 As New System.Drawing.Font(FontFamily.GenericSansSerif, 7, FontStyle.Bold)
         ' Averaging applies only when it is enabled and speed is below 2. On the first call after
         ' moving (Target_Mode 1), the sample count and stored position are cleared so a new
         ' average starts. Target_Mode 0 means stationary and 1 means moving.
@@ -124,15 +124,15 @@ Partial Public Class Form1
             ' mean 8 m/s. Then 4000 m / 8 = 500 s is added to local time.
             If Average_speed > 0 Then
                 If Unit = 0 Then
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
+                    text = Format(System.DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round((Distance / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
                 Else
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / 3.28083990 / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
+                    text = Format(System.DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round((Distance / 3.28083990 / ((GPS_Speed / 3.6 + Average_speed / 3.6) / 2)), 0)), "HH:mm:ss")
                 End If
             ElseIf GPS_Speed > 0 Then
                 If Unit = 0 Then
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / (GPS_Speed / 3.6)), 0)), "HH:mm:ss")
+                    text = Format(System.DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round((Distance / (GPS_Speed / 3.6)), 0)), "HH:mm:ss")
                 Else
-                    text = Format(CDate(System.DateTime.UtcNow.ToLocalTime).AddSeconds(Math.Round((Distance / 3.28083990 / (GPS_Speed / 3.6)), 0)), "HH:mm:ss")
+                    text = Format(System.DateTime.UtcNow.ToLocalTime.AddSeconds(Math.Round((Distance / 3.28083990 / (GPS_Speed / 3.6)), 0)), "HH:mm:ss")
                 End If
             Else
                 text = "--:--:--"
@@ -289,7 +289,7 @@ Partial Public Class Form1
                     alt = T_positions(CInt(ListView1.Items(i).SubItems(0).Text)).alt
                     ' Track points carry no name, so one is built from language entry 171 and the
                     ' index.
-                    name = Language(171) & " (" & ListView1.Items(i).SubItems(0).Text.ToString & ")"
+                    name = Language(171) & " (" & ListView1.Items(i).SubItems(0).Text & ")"
                 Case 4
                     lat = R_positions(CInt(ListView1.Items(i).SubItems(0).Text)).lat
                     lon = R_positions(CInt(ListView1.Items(i).SubItems(0).Text)).lon
