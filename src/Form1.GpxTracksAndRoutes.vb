@@ -26,11 +26,9 @@ Partial Public Class Form1
         Dim i_tmp As Integer
         Dim content As String
         Dim xml_count As Integer
-        Dim app_path As String
         Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, inInterval, in_some As Boolean
         Dim fInfo As FileInfo
 
-        app_path = GetAppPath()
         File_in_uso = filename
         PrgBar.Value = 0
         PrgBar.Visible = True
@@ -156,12 +154,10 @@ Partial Public Class Form1
         Dim i_tmp As Integer
         Dim content As String
         Dim xml_count As Integer
-        Dim app_path As String
         Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, in_some As Boolean
         Dim fInfo As FileInfo
         Dim heading_from_prec, heading_to_actual, distance_prec_act As Double
 
-        app_path = GetAppPath()
         File_in_uso = filename
         PrgBar.Value = 0
         PrgBar.Visible = True

@@ -231,9 +231,7 @@ Partial Public Class Form1
         Dim fi As FileInfo
         Dim NewResult As Boolean
         Dim Fsr As StreamReader
-        Dim App_Path As String
 
-        App_Path = GetAppPath()
         fullpath = filename
 
         PrgBar.Value = 0

@@ -110,8 +110,7 @@ Partial Public Class Form1
         ' Finds the current culture's decimal separator: 1.1 formats as "1.1" or "1,1", and
         ' character 1 is the separator. The saved files use ".", which is swapped for this
         ' character before each CDbl.
-        Dim x As Double = 1.1
-        Decimal_digit = x.ToString 'Decimal_digit identification
+        Decimal_digit = (1.1).ToString 'Decimal_digit identification
         Decimal_digit = Decimal_digit.Substring(1, 1)
 
 

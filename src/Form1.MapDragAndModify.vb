@@ -15,7 +15,7 @@ Partial Public Class Form1
         Dim xi, yi As Integer
         Dim thick_pen As Pen
         Dim fnt As Font
-        Dim Dist_temp, Dist_track_save As Double
+        Dim Dist_track_save As Double
         Dim lin_brush As SolidBrush
         Dim myRect As RectangleF
 
@@ -33,8 +33,7 @@ Partial Public Class Form1
                 cur_y = Math.Abs(yi - oldY)
                 ' Adds the length of this mouse segment, in pixels divided by 1.23, to the running
                 ' total; a move of 3 px across and 4 px down adds 5 / 1.23 ≈ 4.07 to Dist_pix.
-                Dist_temp = Math.Sqrt(cur_x * cur_x + cur_y * cur_y) / 1.23
-                Dist_pix = Dist_pix + Dist_temp
+                Dist_pix = Dist_pix + Math.Sqrt(cur_x * cur_x + cur_y * cur_y) / 1.23
                 Dim line_pen As Pen = New Pen(Color.DarkBlue)
                 device.DrawLine(line_pen, oldX, oldY, xi, yi)
                 line_pen.Dispose()

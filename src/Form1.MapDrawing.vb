@@ -1193,9 +1193,6 @@ Partial Public Class Form1
 
             ' Translate the scene down and forward 
             If is_map_perspective = 1 Then
-                Dim PanelImage2 As Bitmap
-                PanelImage2 = map_offscreen
-
                 ' Tilt view: each source row y is copied into one destination band. The band
                 ' starts at y / 2^(H/y − 1), where H is Map_Base.Height. With H = 320, row 320
                 ' lands at 320, row 160 at 80 and row 80 at 10. The upper part of the picture is
@@ -1219,7 +1216,7 @@ Partial Public Class Form1
                     ' neighbouring bands touch and no white lines show between them.
                     trackdest_o.Height = Math.Abs((((y + 1) / Math.Pow(2, (Map_Base.Height / (y + 1)) - 1)) - (y / Math.Pow(2, (Map_Base.Height / y) - 1)))) + 1
 
-                    g.DrawImage(PanelImage2, trackdest_o, trackorig_o, GraphicsUnit.Pixel)
+                    g.DrawImage(map_offscreen, trackdest_o, trackorig_o, GraphicsUnit.Pixel)
 
                 Next
             End If

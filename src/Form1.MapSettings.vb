@@ -67,7 +67,6 @@ Partial Public Class Form1
             End Try
             Try  ' regenerate gmi file (to make sure set1 and set 2 are always in separate lines!).
                 If Me.Map_calibrated = True And map_from_GTM = 0 Then
-                    Dim filecop As String = GetAppPath()
                     ' The .gmi name is the map name cut at its last "." and is overwritten each
                     ' time.
                     Dim Mystream As StreamWriter = New StreamWriter(Map_fname.Remove(Map_fname.LastIndexOf("."), Map_fname.Length - Map_fname.LastIndexOf(".")) & ".gmi", False)

@@ -469,12 +469,8 @@ Partial Public Class Form1
     End Sub
 
     Public Function String_width(ByVal str_m As String, ByVal f_m As Font, ByVal g_m As Graphics) As Integer
-        Dim width_ret As Integer
-        Dim Str_width_s As New SizeF
-        Str_width_s = g_m.MeasureString(str_m, f_m)
-        ' Assigning the Single width to an Integer rounds it to whole pixels.
-        width_ret = Str_width_s.Width
-        Return width_ret
+        ' Returning the Single width as an Integer rounds it to whole pixels.
+        Return g_m.MeasureString(str_m, f_m).Width
     End Function
 
     Private Sub MenuItem58_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem58.Click
@@ -537,12 +533,10 @@ Partial Public Class Form1
         ' points give 0.
         If t_max > 1 Then
             Dim i, Next_i As Integer
-            Dim Seg_dist As Double
             Track_length = 0
             For i = 1 To t_max - 1
                 Next_i = i + 1
-                Seg_dist = GPS_Distance(T_positions(i).lat, T_positions(i).lon, T_positions(Next_i).lat, T_positions(Next_i).lon)
-                Track_length = Track_length + Seg_dist
+                Track_length = Track_length + GPS_Distance(T_positions(i).lat, T_positions(i).lon, T_positions(Next_i).lat, T_positions(Next_i).lon)
             Next
         Else
             Track_length = 0

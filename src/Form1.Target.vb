@@ -650,10 +650,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub MenuItem46_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem46.Click
-        Dim dir_app As String
-        dir_app = GetAppPath()
         ' The help page is expected next to the application.
-        OpenNETCF.Diagnostics.Process.Start("iexplore.exe", dir_app & "\help.htm")
+        OpenNETCF.Diagnostics.Process.Start("iexplore.exe", GetAppPath() & "\help.htm")
     End Sub
 
     

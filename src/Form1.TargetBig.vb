@@ -10,7 +10,6 @@ Partial Public Class Form1
 #Region "Calculate distance direction from "
     Private Sub Display_Target_Big()
         Dim Distance As Double
-        Dim k As String = GetAppPath()
         Dim dist_num As String
         Dim dist_unit As String
         If Not bitmap_offscreen_target Is Nothing Then
@@ -140,7 +139,7 @@ Partial Public Class Form1
 
             g.DrawString(text, l_font3, myBrushDarkBlue, 15 * is_PDA_VGA, 30 * is_PDA_VGA)
 
-            Dim l_text1, l_text2, l_text3 As String
+            Dim l_text1, l_text3 As String
 
             If Unit = 0 Then
                 l_text1 = Math.Round(GPS_Alt, 1).ToString + " m"
