@@ -114,7 +114,7 @@ Partial Public Class Form1
                     device = Graphics.FromImage(map_offscreen)
                     Dim whi_pen = New Pen(Color.White)
                     Dim bla_pen = New Pen(Color.Black)
-                    Dim bla_pen_wide = New Pen(Color.LightGray)
+                    Dim grid_pen = New Pen(Color.LightGray)
                     Dim x, y As Integer
                     Dim region As Rectangle
                     If Blank_map = 0 Then
@@ -132,10 +132,10 @@ Partial Public Class Form1
                     ' Mod binds tighter than +, so the grid is shifted by cx Mod width. Running
                     ' from -width to 2 × width keeps lines across the whole view for any offset.
                     For x = -Map_Base.Width To Map_Base.Width * 2 Step 50
-                        device.DrawLine(bla_pen_wide, x + cx Mod Map_Base.Width, 0, x + cx Mod Map_Base.Width, Map_Base.Height)
+                        device.DrawLine(grid_pen, x + cx Mod Map_Base.Width, 0, x + cx Mod Map_Base.Width, Map_Base.Height)
                     Next
                     For y = -Map_Base.Height To Map_Base.Height * 2 Step 50
-                        device.DrawLine(bla_pen_wide, 0, y + cy Mod Map_Base.Height, Map_Base.Width, y + cy Mod Map_Base.Height)
+                        device.DrawLine(grid_pen, 0, y + cy Mod Map_Base.Height, Map_Base.Width, y + cy Mod Map_Base.Height)
                     Next
 
 
@@ -161,7 +161,7 @@ Partial Public Class Form1
 
                     device.DrawRectangle(bla_pen, 0, 0, Map_Base.Size.Width - 1, Map_Base.Size.Height - 1)
                     Map_Base.Image = map_offscreen
-                    device.Dispose() : whi_pen.Dispose() : bla_pen.Dispose() : bla_pen_wide.Dispose() : img_attr.Dispose()
+                    device.Dispose() : whi_pen.Dispose() : bla_pen.Dispose() : grid_pen.Dispose() : img_attr.Dispose()
                 End If
                 ' The anchor only moves when the pan is accepted. After a refused move, the next
                 ' delta is still measured from the last accepted point.
@@ -289,16 +289,16 @@ Partial Public Class Form1
 
         Dim index As Integer
         Dim retrieve_desc As String
-        Dim speed_send As Double
+        Dim Heading_mod As Double
         Dim Lat_mod, Lon_mod, Elev_mod As Double
         Dim Selected_Indices As ListView.SelectedIndexCollection = ListView1.SelectedIndices
         Dim cname, cdate2 As String
         Dim retrieve_type As String
         Dim i2 As Byte
-        Dim tempstr As Double
+        Dim Speed_mod As Double
 
         ' -1 stays unless a position record supplies its heading.
-        speed_send = -1
+        Heading_mod = -1
         ' -1 marks "nothing selected"; For Each overwrites it, so the panel opens only when a row
         ' is selected. With several rows selected, the last one wins.
         index = -1
@@ -340,8 +340,8 @@ Partial Public Class Form1
                     Label4.Text = Language(207) & ":"
                     Label25.Text = Language(168) & ":"
                     Label27.Text = Language(166) & ":"
-                    tempstr = P_positions(CInt(ListView1.Items(index).SubItems(0).Text)).speed
-                    speed_send = P_positions(CInt(ListView1.Items(index).SubItems(0).Text)).heading
+                    Speed_mod = P_positions(CInt(ListView1.Items(index).SubItems(0).Text)).speed
+                    Heading_mod = P_positions(CInt(ListView1.Items(index).SubItems(0).Text)).heading
                 Case 3  ' Tracks record
                     Lat_mod = T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).lat
                     Lon_mod = T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).lon
@@ -352,7 +352,7 @@ Partial Public Class Form1
                     Label4.Text = Language(207) & ":"
                     Label25.Text = Language(168) & ":"
                     Label27.Text = Language(213) & ":"
-                    tempstr = T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).speed
+                    Speed_mod = T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).speed
                     cdate2 = TS_to_Date(T_positions(CInt(ListView1.Items(index).SubItems(0).Text)).rec_date, True)
                 Case 4
                     Lat_mod = R_positions(CInt(ListView1.Items(index).SubItems(0).Text)).lat
@@ -416,13 +416,13 @@ Partial Public Class Form1
             ' list's detail screen shows them.
             If active_wp_type = 2 Or active_wp_type = 3 Then
                 If Unit = 0 Then
-                    Label26.Text = Round(tempstr, 2).ToString & " km/h"
+                    Label26.Text = Round(Speed_mod, 2).ToString & " km/h"
                 ElseIf Unit = 1 Then
-                    Label26.Text = Round(tempstr / 1.6, 2).ToString & " mph"
+                    Label26.Text = Round(Speed_mod / 1.6, 2).ToString & " mph"
                 Else
-                    Label26.Text = Round(tempstr / 1.852, 2).ToString & " knot"
+                    Label26.Text = Round(Speed_mod / 1.852, 2).ToString & " knot"
                 End If
-                If active_wp_type = 2 Then Label28.Text = Round(speed_send, 2).ToString & "°" Else Label28.Text = cdate2
+                If active_wp_type = 2 Then Label28.Text = Round(Heading_mod, 2).ToString & "°" Else Label28.Text = cdate2
                 ComboBox4.Visible = False : TextBox12.Visible = False
                 Label26.Visible = True : Label28.Visible = True
             End If

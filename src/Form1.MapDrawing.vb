@@ -45,7 +45,7 @@ Partial Public Class Form1
         Dim Track_Map_transl_x, Track_Map_transl_y As Long
         Dim arrow_index3 As Integer
         Dim Transl_y, Transl_x As Integer
-        Dim Rect_Y As Double
+        Dim Row_widening As Double
         Dim GPS_indicator_X1, GPS_indicator_Y1 As Integer
         Dim MyX As Long, MyY As Long
         Dim Map_indicator_X_long, Map_indicator_Y_long As Long
@@ -59,15 +59,15 @@ Partial Public Class Form1
         Dim partnerheading As Double
         Dim label_rect As RectangleF, coord_rect_W As RectangleF, coord_rect_S As RectangleF
         Dim Latitude_Label, Longitude_Label As Double
-        Dim Latlabel As String
+        Dim Longitude_String As String
         Dim arrow_index1, arrow_index2 As Integer
         Dim arrow_indexT As Integer
-        Dim LatLon_String As String
+        Dim Latitude_String As String
         Dim temp_px, temp_py As Double
         Dim m_index, g_index As Integer
         Dim Trkpt_Minx, Trkpt_Miny, Trkpt_Maxx, Trkpt_Maxy As Long
-        Dim Indicator_angle_255 As Double
-        Dim RedBrush As SolidBrush, LightBlueBrush As SolidBrush
+        Dim Indicator_angle As Double
+        Dim RedBrush As SolidBrush, BlueBrush As SolidBrush
         Dim Indicator_Point1, Indicator_Point2, Indicator_Point3 As Point
         Dim MyPointArray() As Point
         Dim M As Integer
@@ -995,32 +995,32 @@ Partial Public Class Form1
             If Show_direction = 1 And Map_calibrated = True Then
                 ' GPS_Direction is converted with CDbl, which follows the current culture's number
                 ' format.
-                Indicator_angle_255 = CDbl(GPS_Direction) + 360 - Map_rotate_angle
+                Indicator_angle = CDbl(GPS_Direction) + 360 - Map_rotate_angle
                 RedBrush = New SolidBrush(Color.Red)     'Draw the triangle
-                LightBlueBrush = New SolidBrush(Color.Blue)     'Draw the triangle
+                BlueBrush = New SolidBrush(Color.Blue)     'Draw the triangle
                 If is_map_perspective = 1 Then
-                    Indicator_Point1 = New Point(Math.Sin(ToRadians(Indicator_angle_255)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255)) * 6)
-                    Indicator_Point2 = New Point(Math.Sin(ToRadians(Indicator_angle_255 - 150)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255 - 150)) * 6)
-                    Indicator_Point3 = New Point(Math.Sin(ToRadians(Indicator_angle_255 - 210)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255 - 210)) * 6)
+                    Indicator_Point1 = New Point(Math.Sin(ToRadians(Indicator_angle)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle)) * 6)
+                    Indicator_Point2 = New Point(Math.Sin(ToRadians(Indicator_angle - 150)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle - 150)) * 6)
+                    Indicator_Point3 = New Point(Math.Sin(ToRadians(Indicator_angle - 210)) * 6 + MyX, MyY - Math.Cos(ToRadians(Indicator_angle - 210)) * 6)
                     MyPointArray = New Point() {Indicator_Point1, Indicator_Point2, Indicator_Point3}
                     g.FillEllipse(mywhitebrush, MyX - 8, MyY - 8, 16, 16)
                     g.DrawEllipse(myoutpen, MyX - 8, MyY - 8, 16, 16)
                     ' Blue means the averaged fix is shown. The test matches the centring rule at
                     ' 148.
                     If Averaging = 1 And GPS_Speed < 1 And Number_of_data > 2 Then
-                        g.FillPolygon(LightBlueBrush, MyPointArray)
+                        g.FillPolygon(BlueBrush, MyPointArray)
                     Else
                         g.FillPolygon(RedBrush, MyPointArray)
                     End If
                 Else
-                    Indicator_Point1 = New Point(Math.Sin(ToRadians(Indicator_angle_255)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255)) * 6 * is_PDA_VGA)
-                    Indicator_Point2 = New Point(Math.Sin(ToRadians(Indicator_angle_255 - 150)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255 - 150)) * 6 * is_PDA_VGA)
-                    Indicator_Point3 = New Point(Math.Sin(ToRadians(Indicator_angle_255 - 210)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle_255 - 210)) * 6 * is_PDA_VGA)
+                    Indicator_Point1 = New Point(Math.Sin(ToRadians(Indicator_angle)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle)) * 6 * is_PDA_VGA)
+                    Indicator_Point2 = New Point(Math.Sin(ToRadians(Indicator_angle - 150)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle - 150)) * 6 * is_PDA_VGA)
+                    Indicator_Point3 = New Point(Math.Sin(ToRadians(Indicator_angle - 210)) * 6 * is_PDA_VGA + MyX, MyY - Math.Cos(ToRadians(Indicator_angle - 210)) * 6 * is_PDA_VGA)
                     MyPointArray = New Point() {Indicator_Point1, Indicator_Point2, Indicator_Point3}
                     g.FillEllipse(mywhitebrush, MyX - 8 * is_PDA_VGA, MyY - 8 * is_PDA_VGA, 16 * is_PDA_VGA, 16 * is_PDA_VGA)
                     g.DrawEllipse(myoutpen, MyX - 8 * is_PDA_VGA, MyY - 8 * is_PDA_VGA, 16 * is_PDA_VGA, 16 * is_PDA_VGA)
                     If Averaging = 1 And GPS_Speed < 1 And Number_of_data > 2 Then
-                        g.FillPolygon(LightBlueBrush, MyPointArray)
+                        g.FillPolygon(BlueBrush, MyPointArray)
                     Else
                         g.FillPolygon(RedBrush, MyPointArray)
                     End If
@@ -1094,15 +1094,15 @@ Partial Public Class Form1
                     ' Datum_f 0 selects Long_Format, 1 selects Short_Format, and any other value
                     ' selects Short_Format_Deg.
                     If Datum_f = 0 Then
-                        LatLon_String = Language(158) & ": " & Long_Format(Latitude_Label, 1, 0)
-                        Latlabel = Language(159) & ": " & Long_Format(Longitude_Label, 2, 0)
+                        Latitude_String = Language(158) & ": " & Long_Format(Latitude_Label, 1, 0)
+                        Longitude_String = Language(159) & ": " & Long_Format(Longitude_Label, 2, 0)
                     Else
                         If Datum_f = 1 Then
-                            LatLon_String = Language(158) & ": " & Short_Format(Latitude_Label, 1, 0)
-                            Latlabel = Language(159) & ": " & Short_Format(Longitude_Label, 2, 0)
+                            Latitude_String = Language(158) & ": " & Short_Format(Latitude_Label, 1, 0)
+                            Longitude_String = Language(159) & ": " & Short_Format(Longitude_Label, 2, 0)
                         Else
-                            LatLon_String = Language(158) & ": " & Short_Format_Deg(Latitude_Label, 1, 0)
-                            Latlabel = Language(159) & ": " & Short_Format_Deg(Longitude_Label, 2, 0)
+                            Latitude_String = Language(158) & ": " & Short_Format_Deg(Latitude_Label, 1, 0)
+                            Longitude_String = Language(159) & ": " & Short_Format_Deg(Longitude_Label, 2, 0)
                         End If
                     End If
                     ' When the area box holds the top band, the coordinate boxes move down by 16 ×
@@ -1110,17 +1110,17 @@ Partial Public Class Form1
                     If Show_Area_calc = False Then
                         g.FillRectangle(mywhitebrush, 4 * is_PDA_VGA, 4 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
                         g.DrawRectangle(myoutpen, 4 * is_PDA_VGA, 4 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
-                        g.DrawString(LatLon_String, smallitefont, myblackfontbrush, 7 * is_PDA_VGA, 5 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
+                        g.DrawString(Latitude_String, smallitefont, myblackfontbrush, 7 * is_PDA_VGA, 5 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
                         g.FillRectangle(mywhitebrush, 118 * is_PDA_VGA, 4 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
                         g.DrawRectangle(myoutpen, 118 * is_PDA_VGA, 4 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
-                        g.DrawString(Latlabel, smallitefont, myblackfontbrush, 121 * is_PDA_VGA, 5 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
+                        g.DrawString(Longitude_String, smallitefont, myblackfontbrush, 121 * is_PDA_VGA, 5 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
                     Else
                         g.FillRectangle(mywhitebrush, 4 * is_PDA_VGA, 20 * is_PDA_VGA, 100 * is_PDA_VGA, 12 * is_PDA_VGA)
                         g.DrawRectangle(myoutpen, 4 * is_PDA_VGA, 20 * is_PDA_VGA, 100 * is_PDA_VGA, 12 * is_PDA_VGA)
-                        g.DrawString(LatLon_String, smallitefont, myblackfontbrush, 7 * is_PDA_VGA, 21 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
+                        g.DrawString(Latitude_String, smallitefont, myblackfontbrush, 7 * is_PDA_VGA, 21 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
                         g.FillRectangle(mywhitebrush, 118 * is_PDA_VGA, 20 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
                         g.DrawRectangle(myoutpen, 118 * is_PDA_VGA, 20 * is_PDA_VGA, 110 * is_PDA_VGA, 12 * is_PDA_VGA)
-                        g.DrawString(Latlabel, smallitefont, myblackfontbrush, 121 * is_PDA_VGA, 21 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
+                        g.DrawString(Longitude_String, smallitefont, myblackfontbrush, 121 * is_PDA_VGA, 21 * is_PDA_VGA - 2 * (is_PDA_VGA - 1))
                     End If
                 End If
             End If
@@ -1204,14 +1204,14 @@ Partial Public Class Form1
                     trackorig_o.Y = y
                     trackorig_o.Width = Map_Base.Width
                     trackorig_o.Height = 1
-                    ' Rect_Y widens each row by 2y·1.3^(y/H) pixels, and the X of −Rect_Y/2 keeps
+                    ' Row_widening widens each row by 2y·1.3^(y/H) pixels, and the X of −Row_widening/2 keeps
                     ' the row centred. With H = 320 the top row gains about 2 pixels and the
                     ' bottom row about 832, that is 416 on each side.
-                    Rect_Y = (y * 2) * Math.Pow(1.3, y / Map_Base.Height)
+                    Row_widening = (y * 2) * Math.Pow(1.3, y / Map_Base.Height)
 
-                    trackdest_o.X = -Rect_Y / 2
+                    trackdest_o.X = -Row_widening / 2
                     trackdest_o.Y = y / Math.Pow(2, (Map_Base.Height / y) - 1)
-                    trackdest_o.Width = Map_Base.Width + Rect_Y
+                    trackdest_o.Width = Map_Base.Width + Row_widening
                     ' Each band is as tall as the gap to the next row's band plus one pixel, so
                     ' neighbouring bands touch and no white lines show between them.
                     trackdest_o.Height = Math.Abs((((y + 1) / Math.Pow(2, (Map_Base.Height / (y + 1)) - 1)) - (y / Math.Pow(2, (Map_Base.Height / y) - 1)))) + 1
@@ -1242,11 +1242,11 @@ Partial Public Class Form1
                         GPS_indicator_Y1 = 14 * is_PDA_VGA
                     End If
                 End If
-                Indicator_angle_255 = Map_rotate_angle
+                Indicator_angle = Map_rotate_angle
                 ' M takes 0, 90, 180 and 270. Each spoke is turned by the view angle, so the red
                 ' spoke shows where north is.
                 For M = 0 To 350 Step 90
-                    back_angle_radian = ToRadians(M - Indicator_angle_255)
+                    back_angle_radian = ToRadians(M - Indicator_angle)
                     If M = 0 Then
                         ' The north spoke is drawn nine times at one-pixel offsets to make it
                         ' thicker.

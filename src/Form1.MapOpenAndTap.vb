@@ -110,8 +110,8 @@ Partial Public Class Form1
                     Reader = New StreamReader(Map_fname)
                     ' The first line of a .gtm file comes before the calibration points, so it is
                     ' read first and the following reads start at Set1_x.
-                    Dim tx As Integer = CInt(Reader.ReadLine)
-                    tx = tx + (tx.ToString).Length
+                    Dim header_length As Integer = CInt(Reader.ReadLine)
+                    header_length = header_length + (header_length.ToString).Length
                     Set1_x = CInt(Reader.ReadLine)
                     Set1_y = CInt(Reader.ReadLine)
                     Set2_x = CInt(Reader.ReadLine)
@@ -219,7 +219,7 @@ Partial Public Class Form1
         oldX = e.X
         oldY = e.Y
         If Map_tap_mode = 1 And is_map_perspective = 0 Then
-            Dim j, trx, [try] As Integer
+            Dim j, pt_x, pt_y As Integer
             Dim MeMenuItem1 As New MenuItem
             Dim MeMenuItem2 As New MenuItem
             Dim MeMenuItem3 As New MenuItem
@@ -266,9 +266,9 @@ Partial Public Class Form1
             End If
             If p_max > 0 And Map_calibrated Then
                 For j = 1 To p_max
-                    trx = CInt(Math.Round((P_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
-                    [try] = CInt(Math.Round((Map_lat_ref - P_positions(j).lat) * Pix_y_2_Lat + cy))
-                    If Tap_x <= trx + 8 And Tap_x >= trx - 8 And Tap_y <= [try] + 8 And Tap_y >= [try] - 8 Then
+                    pt_x = CInt(Math.Round((P_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
+                    pt_y = CInt(Math.Round((Map_lat_ref - P_positions(j).lat) * Pix_y_2_Lat + cy))
+                    If Tap_x <= pt_x + 8 And Tap_x >= pt_x - 8 And Tap_y <= pt_y + 8 And Tap_y >= pt_y - 8 Then
                         trpa = j
                         map_wp_index = j
                         map_wp_type = 2
@@ -277,9 +277,9 @@ Partial Public Class Form1
             End If
             If r_max > 0 And Map_calibrated Then
                 For j = 1 To r_max
-                    trx = CInt(Math.Round((R_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
-                    [try] = CInt(Math.Round((Map_lat_ref - R_positions(j).lat) * Pix_y_2_Lat + cy))
-                    If Tap_x <= trx + 5 And Tap_x >= trx - 5 And Tap_y <= [try] + 5 And Tap_y >= [try] - 5 Then
+                    pt_x = CInt(Math.Round((R_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
+                    pt_y = CInt(Math.Round((Map_lat_ref - R_positions(j).lat) * Pix_y_2_Lat + cy))
+                    If Tap_x <= pt_x + 5 And Tap_x >= pt_x - 5 And Tap_y <= pt_y + 5 And Tap_y >= pt_y - 5 Then
                         trpe = j
                         map_wp_index = j
                         map_wp_type = 4
@@ -315,9 +315,9 @@ Partial Public Class Form1
                 If Tr_interval = 0 Then passo = 1
                 If passo < 1 Then passo = 1
                 For j = 1 To t_max Step CInt(passo)
-                    trx = CInt(Math.Round((T_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
-                    [try] = CInt(Math.Round((Map_lat_ref - T_positions(j).lat) * Pix_y_2_Lat + cy))
-                    If Tap_x <= trx + 5 And Tap_x >= trx - 5 And Tap_y <= [try] + 5 And Tap_y >= [try] - 5 Then
+                    pt_x = CInt(Math.Round((T_positions(j).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
+                    pt_y = CInt(Math.Round((Map_lat_ref - T_positions(j).lat) * Pix_y_2_Lat + cy))
+                    If Tap_x <= pt_x + 5 And Tap_x >= pt_x - 5 And Tap_y <= pt_y + 5 And Tap_y >= pt_y - 5 Then
                         trpb = j
                         map_wp_index = j
                         map_wp_type = 3
@@ -326,9 +326,9 @@ Partial Public Class Form1
                 ' The last point is tested on its own because the stride may step over it. Its
                 ' tighter ±3 box overrides any earlier track hit.
                 If t_max > 2 Then
-                    trx = CInt(Math.Round((T_positions(t_max).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
-                    [try] = CInt(Math.Round((Map_lat_ref - T_positions(t_max).lat) * Pix_y_2_Lat + cy))
-                    If Tap_x <= trx + 3 And Tap_x >= trx - 3 And Tap_y <= [try] + 3 And Tap_y >= [try] - 3 Then
+                    pt_x = CInt(Math.Round((T_positions(t_max).lon - Map_lon_ref) * Pix_x_2_Lon + cx))
+                    pt_y = CInt(Math.Round((Map_lat_ref - T_positions(t_max).lat) * Pix_y_2_Lat + cy))
+                    If Tap_x <= pt_x + 3 And Tap_x >= pt_x - 3 And Tap_y <= pt_y + 3 And Tap_y >= pt_y - 3 Then
                         trpb = t_max
                         map_wp_index = t_max
                         map_wp_type = 3
