@@ -25,8 +25,8 @@ Partial Public Class Form1
         Dim File_in_uso As String
         Dim i_tmp As Integer
         Dim content As String
-        Dim xml_count As Integer
-        Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, inInterval, in_some As Boolean
+        Dim file_length As Integer
+        Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, inInterval, inType As Boolean
         Dim fInfo As FileInfo
 
         File_in_uso = filename
@@ -47,13 +47,13 @@ Partial Public Class Form1
             xmlFile.XmlResolver = Nothing
             '--------------------------------
             fInfo = New FileInfo(File_in_uso)
-            xml_count = fInfo.Length
+            file_length = fInfo.Length
             '--------------------------------
             If app_mode = 0 Then t_max = 0
-            inTrackpoint = False : inName = False : in_some = False : inEle = False : inDesc = False : inTime = False : inSpeed = False : inInterval = False
+            inTrackpoint = False : inName = False : inType = False : inEle = False : inDesc = False : inTime = False : inSpeed = False : inInterval = False
             ' Files of 10 bytes or less are not parsed, and the list keeps whatever the app_mode
             ' rule above left in it.
-            If xml_count > 10 Then
+            If file_length > 10 Then
                 While xmlFile.Read()
                     Select Case xmlFile.NodeType
                         Case XmlNodeType.Element ' The node is an element.
@@ -86,7 +86,7 @@ Partial Public Class Form1
                                 End If
                             End If
                             If xmlFile.Name.ToLower = "name" Then inName = True
-                            If xmlFile.Name.ToLower = "type" Then in_some = True
+                            If xmlFile.Name.ToLower = "type" Then inType = True
                             If xmlFile.Name.ToLower = "ele" Then inEle = True
                             If xmlFile.Name.ToLower = "desc" Then inDesc = True
                             If xmlFile.Name.ToLower = "time" Then inTime = True
@@ -120,15 +120,15 @@ Partial Public Class Form1
                         Case XmlNodeType.EndElement
                             If xmlFile.Name.ToLower = "trkpt" Then inTrackpoint = False
                             If xmlFile.Name.ToLower = "name" Then inName = False
-                            If xmlFile.Name.ToLower = "type" Then in_some = False
+                            If xmlFile.Name.ToLower = "type" Then inType = False
                             If xmlFile.Name.ToLower = "ele" Then inEle = False
                             If xmlFile.Name.ToLower = "desc" Then inDesc = False
                             If xmlFile.Name.ToLower = "speed" Then inSpeed = False
                             If xmlFile.Name.ToLower = "time" Then inTime = False
                             If xmlFile.Name.ToLower = "interval" Then inInterval = False
                     End Select
-                    If xmlFile.LineNumber / (xml_count / 4000) < 100 Then
-                        PrgBar.Value = xmlFile.LineNumber / (xml_count / 4000)
+                    If xmlFile.LineNumber / (file_length / 4000) < 100 Then
+                        PrgBar.Value = xmlFile.LineNumber / (file_length / 4000)
                     Else
                         PrgBar.Value = 100
                     End If
@@ -153,8 +153,8 @@ Partial Public Class Form1
         Dim File_in_uso As String
         Dim i_tmp As Integer
         Dim content As String
-        Dim xml_count As Integer
-        Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, in_some As Boolean
+        Dim file_length As Integer
+        Dim inTrackpoint, inName, inEle, inDesc, inTime, inSpeed, inType As Boolean
         Dim fInfo As FileInfo
         Dim heading_from_prec, heading_to_actual, distance_prec_act As Double
 
@@ -171,11 +171,11 @@ Partial Public Class Form1
             xmlFile.XmlResolver = Nothing
             '--------------------------------
             fInfo = New FileInfo(File_in_uso)
-            xml_count = fInfo.Length
+            file_length = fInfo.Length
             '--------------------------------
             If app_mode = 0 Then r_max = 0
-            inTrackpoint = False : inName = False : in_some = False : inEle = False : inDesc = False : inTime = False : inSpeed = False
-            If xml_count > 10 Then
+            inTrackpoint = False : inName = False : inType = False : inEle = False : inDesc = False : inTime = False : inSpeed = False
+            If file_length > 10 Then
                 While xmlFile.Read()
                     Select Case xmlFile.NodeType
                         Case XmlNodeType.Element ' The node is an element.
@@ -260,7 +260,7 @@ Partial Public Class Form1
                                 End If
                             End If
                             If xmlFile.Name.ToLower = "name" Then inName = True
-                            If xmlFile.Name.ToLower = "type" Then in_some = True
+                            If xmlFile.Name.ToLower = "type" Then inType = True
                             If xmlFile.Name.ToLower = "ele" Then inEle = True
                             If xmlFile.Name.ToLower = "desc" Then inDesc = True
                             If xmlFile.Name.ToLower = "time" Then inTime = True
@@ -281,13 +281,13 @@ Partial Public Class Form1
                                 ' was created.
                                 If inName = True Then R_positions(r_max).name = xmlFile.Value
                                 If inDesc = True Then R_positions(r_max).desc = xmlFile.Value
-                                If in_some = True Then R_positions(r_max).type = xmlFile.Value
+                                If inType = True Then R_positions(r_max).type = xmlFile.Value
                             End If
                         Case XmlNodeType.CDATA
                             If inTrackpoint = True Then
                                 If inName = True Then R_positions(r_max).name = xmlFile.Value
                                 If inDesc = True Then R_positions(r_max).desc = xmlFile.Value
-                                If in_some = True Then R_positions(r_max).type = xmlFile.Value
+                                If inType = True Then R_positions(r_max).type = xmlFile.Value
                             End If
                         Case XmlNodeType.ProcessingInstruction
                         Case XmlNodeType.Comment
@@ -296,15 +296,15 @@ Partial Public Class Form1
                         Case XmlNodeType.EndElement
                             If xmlFile.Name.ToLower = "trkpt" Or xmlFile.Name.ToLower = "rtept" Then inTrackpoint = False
                             If xmlFile.Name.ToLower = "name" Then inName = False
-                            If xmlFile.Name.ToLower = "type" Then in_some = False
+                            If xmlFile.Name.ToLower = "type" Then inType = False
                             If xmlFile.Name.ToLower = "ele" Then inEle = False
                             If xmlFile.Name.ToLower = "desc" Then inDesc = False
                             If xmlFile.Name.ToLower = "speed" Then inSpeed = False
                             If xmlFile.Name.ToLower = "time" Then inTime = False
                     End Select
 
-                    If xmlFile.LineNumber / (xml_count / 4000) < 100 Then
-                        PrgBar.Value = xmlFile.LineNumber / (xml_count / 4000)
+                    If xmlFile.LineNumber / (file_length / 4000) < 100 Then
+                        PrgBar.Value = xmlFile.LineNumber / (file_length / 4000)
                     Else
                         PrgBar.Value = 100
                     End If

@@ -25,7 +25,7 @@ Partial Public Class Form1
     Private Sub Parse_GC_waypoints_from_gpx(ByVal PrgBar As System.Windows.Forms.ProgressBar)
         Dim myXmlReader As XmlTextReader = Nothing
         Dim myCount, iLoop, len As Integer
-        Dim s_name, s_ele, s_desc, s_id As Boolean
+        Dim s_name, s_ele, s_desc, s_type As Boolean
         Dim fi As FileInfo
         Dim NewResult As Boolean
         Dim Fsr As StreamReader
@@ -59,7 +59,7 @@ Partial Public Class Form1
             ' False) is True, True = False is False, and False = False is True, so NewResult
             ' starts as Not True = False. Text that comes before the first wpt is therefore
             ' ignored.
-            NewResult = Not (s_name = s_id = s_ele = s_desc)
+            NewResult = Not (s_name = s_type = s_ele = s_desc)
 
             ' Verify if we need to read the XML steam
             If len > 10 Then
@@ -128,8 +128,7 @@ Partial Public Class Form1
                                 s_name = True
                             End If
                             If myXmlReader.Name.ToLower = "type" Then ' Waypoint type
-                                ' In this method s_id marks the type element.
-                                s_id = True
+                                s_type = True
                             End If
                             If myXmlReader.Name.ToLower = "ele" Then ' Altitude
                                 s_ele = True
@@ -151,7 +150,7 @@ Partial Public Class Form1
                                 If s_desc Then ' Description
                                     G_positions(g_max).desc = myXmlReader.Value
                                 End If
-                                If s_id Then ' Type
+                                If s_type Then ' Type
                                     G_positions(g_max).type = myXmlReader.Value
                                 End If
                             End If
@@ -162,7 +161,7 @@ Partial Public Class Form1
                                 If s_name Then ' Name of waypoint
                                     G_positions(g_max).name = myXmlReader.Value
                                 End If
-                                If s_id Then ' Type
+                                If s_type Then ' Type
                                     G_positions(g_max).type = myXmlReader.Value
                                 End If
                                 If s_desc Then ' Description
@@ -184,7 +183,7 @@ Partial Public Class Form1
                                 s_name = False
                             End If
                             If myXmlReader.Name.ToLower = "type" Then ' Waypoint type
-                                s_id = False
+                                s_type = False
                             End If
                             If myXmlReader.Name.ToLower = "ele" Then ' Altitude
                                 s_ele = False
