@@ -123,7 +123,7 @@ Partial Public Class Form1
     ''' OK_Target_Click reads them and filled again in the new format, then the data screen, the
     ''' open position screen (MenuItem67, the one that shows Cancel_View) and the map are redrawn.
     ''' </summary>
-    Public Sub Refresh_date()
+    Public Sub Refresh_data()
         If TextBox3.Visible Then
             Try
                 Dim box() As TextBox = {TextBox3, TextBox4, TextBox5, TextBox8, TextBox7, TextBox6}

@@ -44,9 +44,9 @@ Partial Public Class Form1
 
         ' One sample per tick with a new fix: while capturing a position, or standing still (below
         ' 2 km/h, the limit the map and the big compass use) with averaging on. Number_of_data stops
-        ' at Num_of_Tests, after which each new sample still moves the mean by 1/Num_of_Tests.
+        ' at Num_of_samples, after which each new sample still moves the mean by 1/Num_of_samples.
         If new_pos And GPS_Active And (Get_pos_in_progress Or (Averaging = 1 And GPS_Speed < 2)) Then
-            If Number_of_data < Num_of_Tests Then Number_of_data = Number_of_data + 1
+            If Number_of_data < Num_of_samples Then Number_of_data = Number_of_data + 1
             Pos_Lat_Valid = Pos_Lat_Valid + (GPS_Lat - Pos_Lat_Valid) / Number_of_data
             Pos_Lon_Valid = Pos_Lon_Valid + (GPS_Lon - Pos_Lon_Valid) / Number_of_data
             Pos_Alt_Valid = Pos_Alt_Valid + (GPS_Alt - Pos_Alt_Valid) / Number_of_data
@@ -534,7 +534,7 @@ Partial Public Class Form1
         MenuItem49.Checked = False
         MenuItem68.Checked = True
         Datum_f = 2
-        Refresh_date()
+        Refresh_data()
     End Sub
 
     Private Sub MenuItem143_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem143.Click

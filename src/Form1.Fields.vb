@@ -144,7 +144,7 @@ Partial Public Class Form1
     Public Pos_Lat() As Double
     Public Pos_Lon() As Double
     Public Pos_Alt() As Double
-    Public Num_of_Tests As Integer
+    Public Num_of_samples As Integer
     Public Scale_Factor As Integer
     Public Bitmap_original As System.Drawing.Bitmap
     Public Bitmap_original_target As System.Drawing.Bitmap
@@ -211,7 +211,7 @@ Partial Public Class Form1
     Public Show_route As Byte
     Public Show_label As Byte
     Public Show_icon As Byte
-    Public idx As Integer
+    Public Direction_indicator_index As Integer
     Public nearest_route_point As Double
     Public was_key_zoom_out As Boolean
 

@@ -67,7 +67,7 @@ Partial Public Class Form1
 
         track_loaded_as_auto = False
 
-        idx = 0
+        Direction_indicator_index = 0
         nearest_route_point = -1
 
         was_key_zoom_out = False
@@ -130,7 +130,7 @@ Partial Public Class Form1
         End Try
 
         'populating icon types
-        Dim default_icon_type As Byte
+        Dim icon_type_index As Byte
         Dim app_path As String
         Dim icon_load_str As String
         app_path = GetAppPath()
@@ -158,9 +158,9 @@ Partial Public Class Form1
         End Try
         ' Each type is inserted at its own index. ComboBox4 stays aligned with Icon_type only
         ' while the non-empty entries run on from 0 without gaps.
-        For default_icon_type = 0 To 50
-            If Icon_type(default_icon_type) <> "" Then
-                ComboBox4.Items.Insert(default_icon_type, Icon_type(default_icon_type))
+        For icon_type_index = 0 To 50
+            If Icon_type(icon_type_index) <> "" Then
+                ComboBox4.Items.Insert(icon_type_index, Icon_type(icon_type_index))
             End If
         Next
 
@@ -363,7 +363,7 @@ Partial Public Class Form1
 
         Map_tap_mode = 1 'Set default zoom mode
 
-        Num_of_Tests = 100
+        Num_of_samples = 100
         Share = 0
 
         ' In Format, "/" is the culture's date separator, so Start_time may contain another

@@ -233,7 +233,7 @@ Partial Public Class Form1
         End Try
     End Function
 
-    Private Sub SerialPort_DataReceived(ByVal objSentence As NmeaSentence) Handles objParser.SentenceReceived
+    Private Sub objParser_SentenceReceived(ByVal objSentence As NmeaSentence) Handles objParser.SentenceReceived
 
         ' Live receiver data is parsed unless replay is active with a file name set. Or evaluates
         ' both operands.

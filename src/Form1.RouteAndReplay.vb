@@ -423,7 +423,7 @@ Partial Public Class Form1
                         rest = rest.Remove(0, rest.IndexOf("GPVTG") + sentence.Length)
                     Loop
                 End If
-                ' As in SerialPort_DataReceived, only a last sentence without its "*" is kept.
+                ' As in objParser_SentenceReceived, only a last sentence without its "*" is kept.
                 If chunk.LastIndexOf("$") > -1 And chunk.IndexOf("*", chunk.LastIndexOf("$") + 1) = -1 Then
                     From_Last_Logged_Sentence = chunk.Remove(0, chunk.LastIndexOf("$"))
                 Else

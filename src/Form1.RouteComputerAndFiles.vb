@@ -20,7 +20,7 @@ Partial Public Class Form1
     Public bitmap_offscreen_tc As Bitmap
 
     Public nmea_log_filename As String
-    Public px As Byte
+    Public probe_port As Byte
     Public p_found As Boolean
 
     Friend WithEvents MenuItem9 As System.Windows.Forms.MenuItem
@@ -243,11 +243,11 @@ Partial Public Class Form1
                 ' The file is opened in append mode and closed again for every sentence, so each
                 ' line reaches the file as soon as it is written. Errors are swallowed so a
                 ' logging failure does not interrupt reading.
-                Dim sw33 As System.IO.StreamWriter = New System.IO.StreamWriter(nmea_log_filename, True)
+                Dim log_writer As System.IO.StreamWriter = New System.IO.StreamWriter(nmea_log_filename, True)
                 ' Write the Log file
-                sw33.WriteLine("$" & GPS_sent)
+                log_writer.WriteLine("$" & GPS_sent)
 
-                sw33.Close()
+                log_writer.Close()
             Catch ex3 As Exception
 
             End Try
@@ -258,12 +258,12 @@ Partial Public Class Form1
         ' The port scan starts by probing COM1 at 4800 baud. Timer7 then checks once per interval
         ' whether a GPRMC or GPGGA sentence arrived, and moves on to the next port if not.
         p_found = False
-        px = 1
+        probe_port = 1
         Me.GPS_StopRead()
         Me.Start_butt.Visible = True
         Me.Stop_butt.Visible = False
 
-        Me.Port = px
+        Me.Port = probe_port
         Me.objParser.ComPort = Me.Port
         Me.objParser.BaudRate = "4800"
         Try
@@ -328,15 +328,15 @@ Partial Public Class Form1
             Me.BRate = "4800"
 
             Me.MenuItem18.Checked = True
-            MsgBox(Language(235) & px.ToString & ".", MsgBoxStyle.Information, Language(236))
+            MsgBox(Language(235) & probe_port.ToString & ".", MsgBoxStyle.Information, Language(236))
         Else
 
-            ' px runs from 1 to 10, so the bar reaches 100 after the tenth port fails.
-            Me.ProgressBar2.Value = (px * 10)
-            px = px + 1
+            ' probe_port runs from 1 to 10, so the bar reaches 100 after the tenth port fails.
+            Me.ProgressBar2.Value = (probe_port * 10)
+            probe_port = probe_port + 1
 
             ' All ten ports were tried with no data, so the scan falls back to COM1.
-            If px = 11 Then
+            If probe_port = 11 Then
                 Me.ProgressBar2.Visible = False
                 GPS_StopRead()
                 MsgBox(Language(237), MsgBoxStyle.Information, Language(238))
@@ -354,7 +354,7 @@ Partial Public Class Form1
             Else
                 GPS_StopRead()
 
-                Me.Port = px
+                Me.Port = probe_port
 
                 Me.objParser.ComPort = Me.Port
                 Me.objParser.BaudRate = "4800"

@@ -102,7 +102,7 @@ Partial Public Class Form1
         Dim name_wp As String, desc_wp As String
         Dim lat_wp, lon_wp, alt_wp As Double, speed_wp As Double
         Dim desc_type As String
-        Dim Nm As Boolean
+        Dim is_listview_visible As Boolean
 
         For Each t_idx In lvic
             Select Case active_wp_type
@@ -168,9 +168,9 @@ Partial Public Class Form1
             ' Only the waypoint view shows M_positions, so other views are not reloaded.
             ' ListView1's visibility is kept as it was before the reload.
             If active_wp_type = 0 Then
-                Nm = ListView1.Visible
+                is_listview_visible = ListView1.Visible
                 ListView1_upload()
-                ListView1.Visible = Nm
+                ListView1.Visible = is_listview_visible
             End If
 
         Next
@@ -297,7 +297,7 @@ Partial Public Class Form1
         ' indicator is hidden.
         If r_max > 1 And Target_type = 2 And GPS_Valid_Data > 0 Then
             Dim i, j As Integer
-            Dim lat1, lon1, brng_1, lat2, lon2, brng_2 As Double
+            Dim lat1, lon1, brng_1, turn_angle, lon2, brng_2 As Double
             ' The last route point has no outgoing leg, so image 8 is shown instead of a turn
             ' arrow.
             If Map_target_id < r_max Then
@@ -313,21 +313,21 @@ Partial Public Class Form1
                     i = Map_target_id - 1
                     j = Map_target_id
                     brng_2 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(R_positions(i).lon - R_positions(j).lon)) * Math.Cos(ToRadians(R_positions(j).lat)), Math.Cos(ToRadians(R_positions(i).lat)) * Math.Sin(ToRadians(R_positions(j).lat)) - Math.Sin(ToRadians(R_positions(i).lat)) * Math.Cos(ToRadians(R_positions(j).lat)) * Math.Cos(ToRadians(R_positions(i).lon - R_positions(j).lon))) * 180 / Math.PI, 0)
-                    ' lat2 is reused here as the turn angle: the bearing of the leg leaving the
+                    ' The turn angle is the bearing of the leg leaving the
                     ' target minus the bearing of the leg arriving at it, so 0 means straight on.
-                    lat2 = brng_1 - brng_2
+                    turn_angle = brng_1 - brng_2
                 Else
                     ' The first route point has no incoming leg, so the current GPS heading takes
                     ' its place.
-                    lat2 = brng_1 - GPS_Direction
+                    turn_angle = brng_1 - GPS_Direction
                 End If
-                If lat2 < 0.0 Then lat2 = lat2 + 360.0
-                If lat2 > 360.0 Then lat2 = lat2 - 360.0
+                If turn_angle < 0.0 Then turn_angle = turn_angle + 360.0
+                If turn_angle > 360.0 Then turn_angle = turn_angle - 360.0
                 ' Eight 45-degree sectors. A turn of 100 gives 2.22, so image 2. A turn of 350
                 ' gives 7.78, which rounds to 8 and wraps to image 0, the same as 0 degrees.
-                idx = Math.Round(lat2 / 45, 0)
-                If idx = 8 Then idx = 0
-                Direction_indicator.Image = ImageList2.Images(idx)
+                Direction_indicator_index = Math.Round(turn_angle / 45, 0)
+                If Direction_indicator_index = 8 Then Direction_indicator_index = 0
+                Direction_indicator.Image = ImageList2.Images(Direction_indicator_index)
             Else
                 Direction_indicator.Image = ImageList2.Images(8)
             End If
@@ -345,22 +345,22 @@ Partial Public Class Form1
     Sub Track_simplify()
         'Removes track points on nearly straight stretches with similar speed, or closer than 25 meter
         Dim j As Integer, i As Integer = 1
-        Dim Slope1, Slope2, distx As Double
-        Dim do_all As Boolean
+        Dim brng1, brng2, distx As Double
+        Dim is_listview_visible As Boolean
         ProgressBar2.Value = 0
         ProgressBar2.Visible = True
         Do While i < t_max
             If i > 2 Then
-                ' Slope1 is the bearing of the leg i-2 to i-1 and Slope2 the bearing of the leg
+                ' brng1 is the bearing of the leg i-2 to i-1 and brng2 the bearing of the leg
                 ' i-1 to i, both in whole degrees.
-                Slope1 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon)) * Math.Cos(ToRadians(T_positions(i - 1).lat)), Math.Cos(ToRadians(T_positions(i - 2).lat)) * Math.Sin(ToRadians(T_positions(i - 1).lat)) - Math.Sin(ToRadians(T_positions(i - 2).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon))) * 180 / Math.PI, 0)
-                Slope2 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 1).lon - T_positions(i).lon)) * Math.Cos(ToRadians(T_positions(i).lat)), Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Sin(ToRadians(T_positions(i).lat)) - Math.Sin(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lon - T_positions(i).lon))) * 180 / Math.PI, 0)
+                brng1 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon)) * Math.Cos(ToRadians(T_positions(i - 1).lat)), Math.Cos(ToRadians(T_positions(i - 2).lat)) * Math.Sin(ToRadians(T_positions(i - 1).lat)) - Math.Sin(ToRadians(T_positions(i - 2).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i - 2).lon - T_positions(i - 1).lon))) * 180 / Math.PI, 0)
+                brng2 = Math.Round(Math.Atan2(-1 * Math.Sin(ToRadians(T_positions(i - 1).lon - T_positions(i).lon)) * Math.Cos(ToRadians(T_positions(i).lat)), Math.Cos(ToRadians(T_positions(i - 1).lat)) * Math.Sin(ToRadians(T_positions(i).lat)) - Math.Sin(ToRadians(T_positions(i - 1).lat)) * Math.Cos(ToRadians(T_positions(i).lat)) * Math.Cos(ToRadians(T_positions(i - 1).lon - T_positions(i).lon))) * 180 / Math.PI, 0)
                 distx = GPS_Distance(T_positions(i - 2).lat, T_positions(i - 2).lon, T_positions(i - 1).lat, T_positions(i - 1).lon)
                 If Unit <> 0 Then distx = distx / 3.2808399
                 ' Point i-1 is dropped when the course bends less than 15 degrees and the speed
                 ' changes by less than 25. It is also dropped when it lies less than 25 from point
                 ' i-2.
-                If (Math.Abs(Math.IEEERemainder(Slope1 - Slope2, 360)) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
+                If (Math.Abs(Math.IEEERemainder(brng1 - brng2, 360)) < 15 And Math.Abs(T_positions(i - 2).speed - T_positions(i - 1).speed) < 25) Or distx < 25 Then
                     ' Shifting the tail down one place overwrites point i-1. i is not advanced, so
                     ' the point that moved into slot i is next compared with the same i-2.
                     For j = i To t_max
@@ -379,9 +379,9 @@ Partial Public Class Form1
         ProgressBar2.Value = 100
         ProgressBar2.Visible = False
         If active_wp_type = 3 Then
-            do_all = ListView1.Visible
+            is_listview_visible = ListView1.Visible
             ListView1_upload()
-            ListView1.Visible = do_all
+            ListView1.Visible = is_listview_visible
         End If
         If Map_Base.Visible = True Then Display_Map()
     End Sub

@@ -501,17 +501,17 @@ Partial Public Class Form1
         ' As in zoom-in, but a candidate must be at most as detailed as the current view (or the
         ' centre must lie outside the current map).
         If Map_scale < 1 And Blank_map = 0 Then
-            For ccc2 As Integer = 0 To Available_maps_num - 1
-                If Actual_mouse_lat <= Available_maps_lat_max(ccc2) And Actual_mouse_lat >= Available_maps_lat_min(ccc2) And Actual_mouse_lon <= Available_maps_lon_max(ccc2) And Actual_mouse_lon >= Available_maps_lon_min(ccc2) Then
-                    If Available_maps_scale_dif > Math.Abs(Available_maps_scale(ccc2) - Pix_x_2_Lon) Then
-                        If Available_maps_scale(ccc2) <= Pix_x_2_Lon Or _
+            For map_index As Integer = 0 To Available_maps_num - 1
+                If Actual_mouse_lat <= Available_maps_lat_max(map_index) And Actual_mouse_lat >= Available_maps_lat_min(map_index) And Actual_mouse_lon <= Available_maps_lon_max(map_index) And Actual_mouse_lon >= Available_maps_lon_min(map_index) Then
+                    If Available_maps_scale_dif > Math.Abs(Available_maps_scale(map_index) - Pix_x_2_Lon) Then
+                        If Available_maps_scale(map_index) <= Pix_x_2_Lon Or _
                         (Actual_mouse_lon < Map_lon_ref Or _
                          Actual_mouse_lat > Map_lat_ref Or _
                          Actual_mouse_lon > Set1_lon + (MyMap.Width - Set1_x) / (Pix_x_2_Lon / Map_scale) Or _
                          Actual_mouse_lat < Set1_lat - (MyMap.Height - Set1_y) / (Pix_y_2_Lat / Map_scale)) Then
-                            If Available_maps_name(ccc2) <> Map_fname Then
-                                Available_maps_list_index = ccc2
-                                Available_maps_scale_dif = Math.Abs(Available_maps_scale(ccc2) - Pix_x_2_Lon)
+                            If Available_maps_name(map_index) <> Map_fname Then
+                                Available_maps_list_index = map_index
+                                Available_maps_scale_dif = Math.Abs(Available_maps_scale(map_index) - Pix_x_2_Lon)
                                 Backup_map_availability = True
                             End If
                         End If

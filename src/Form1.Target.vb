@@ -141,37 +141,37 @@ Partial Public Class Form1
             If Map_set_mode = 0 Then
 
                 'read name of target here 
-                Dim Cursor As Integer
+                Dim row_index As Integer
                 Dim selRows As ListView.SelectedIndexCollection
                 Dim Curr_Item As String
                 selRows = Me.ListView1.SelectedIndices
                 Curr_Item = ""
-                Cursor = -1
+                row_index = -1
 
                 ' SubItems(0) holds the index into the matching array, as text. With several rows
                 ' selected the last one wins. With none, the name stays empty and Target_type
                 ' keeps its previous value.
-                For Each Cursor In selRows
+                For Each row_index In selRows
                     Select Case active_wp_type
                         Case 0
-                            Curr_Item = M_positions(ListView1.Items(Cursor).SubItems(0).Text).name
+                            Curr_Item = M_positions(ListView1.Items(row_index).SubItems(0).Text).name
                             Target_type = 0
                         Case 1
-                            Curr_Item = G_positions(ListView1.Items(Cursor).SubItems(0).Text).name
+                            Curr_Item = G_positions(ListView1.Items(row_index).SubItems(0).Text).name
                             Target_type = 0 'mine in GPS
 
                         Case 2
-                            Curr_Item = P_positions(ListView1.Items(Cursor).SubItems(0).Text).name
-                            Target_partner = ListView1.Items(Cursor).SubItems(0).Text
+                            Curr_Item = P_positions(ListView1.Items(row_index).SubItems(0).Text).name
+                            Target_partner = ListView1.Items(row_index).SubItems(0).Text
                             Target_type = 1 'partner
                         Case 3
                             ' Standard points have no array, so the name is built from the generic
                             ' label plus the index.
-                            Curr_Item = Language(171) & " (" & ListView1.Items(Cursor).SubItems(0).Text & ")" ' standard point
+                            Curr_Item = Language(171) & " (" & ListView1.Items(row_index).SubItems(0).Text & ")" ' standard point
                             Target_type = 0 'standard
                         Case 4
-                            Curr_Item = R_positions(ListView1.Items(Cursor).SubItems(0).Text).name
-                            Map_target_id = Convert.ToInt32(ListView1.Items(Cursor).SubItems(0).Text)
+                            Curr_Item = R_positions(ListView1.Items(row_index).SubItems(0).Text).name
+                            Map_target_id = Convert.ToInt32(ListView1.Items(row_index).SubItems(0).Text)
                             Target_type = 2 'route
                     End Select
                 Next
@@ -628,14 +628,14 @@ Partial Public Class Form1
 
  
     ''' <summary>
-    ''' Datum_f 0 selects the full format. Refresh_date redraws the shown values in it.
+    ''' Datum_f 0 selects the full format. Refresh_data redraws the shown values in it.
     ''' </summary>
     Private Sub MenuItem48_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem48.Click
         MenuItem48.Checked = True
         MenuItem49.Checked = False
         MenuItem68.Checked = False
         Datum_f = 0
-        Refresh_date()
+        Refresh_data()
     End Sub
 
     ''' <summary>
@@ -646,7 +646,7 @@ Partial Public Class Form1
         MenuItem68.Checked = False
         MenuItem49.Checked = True
         Datum_f = 1
-        Refresh_date()
+        Refresh_data()
     End Sub
 
     Private Sub MenuItem46_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem46.Click
@@ -662,7 +662,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub MenuItem52_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem52.Click
 
-        Dim temp_vs_list As Boolean
+        Dim list_was_visible As Boolean
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Geocaching_fname = OpenFileDialog1.FileName
             If Geocaching_fname.ToLower.EndsWith("loc") Then
@@ -684,9 +684,9 @@ Partial Public Class Form1
             ' The list is rebuilt only while the cache list is active. Its visibility is restored
             ' to what it was before the reload.
             If active_wp_type = 1 Then
-                temp_vs_list = ListView1.Visible
+                list_was_visible = ListView1.Visible
                 ListView1_upload()
-                ListView1.Visible = temp_vs_list
+                ListView1.Visible = list_was_visible
             End If
             ' The map is redrawn so newly loaded points appear on it.
             If Map_Base.Visible = True Then Display_Map()

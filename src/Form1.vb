@@ -257,20 +257,20 @@ Partial Public Class Form1
         ' whose scale is closest to the current one. The first map found wins a tie, and the
         ' current file is never picked.
         If Map_scale > 1 And Blank_map = 0 Then
-            For ccc2 As Integer = 0 To Available_maps_num - 1
-                If Actual_mouse_lat <= Available_maps_lat_max(ccc2) And Actual_mouse_lat >= Available_maps_lat_min(ccc2) And Actual_mouse_lon <= Available_maps_lon_max(ccc2) And Actual_mouse_lon >= Available_maps_lon_min(ccc2) Then
-                    If Available_maps_scale_dif > Math.Abs(Available_maps_scale(ccc2) - Pix_x_2_Lon) Then
+            For map_index As Integer = 0 To Available_maps_num - 1
+                If Actual_mouse_lat <= Available_maps_lat_max(map_index) And Actual_mouse_lat >= Available_maps_lat_min(map_index) And Actual_mouse_lon <= Available_maps_lon_max(map_index) And Actual_mouse_lon >= Available_maps_lon_min(map_index) Then
+                    If Available_maps_scale_dif > Math.Abs(Available_maps_scale(map_index) - Pix_x_2_Lon) Then
                         ' A candidate must be at least as detailed, or the centre must lie outside
                         ' the current map. That edge is computed from Set1 and the unscaled bitmap
                         ' size.
-                        If Available_maps_scale(ccc2) >= Pix_x_2_Lon Or _
+                        If Available_maps_scale(map_index) >= Pix_x_2_Lon Or _
                         (Actual_mouse_lon < Map_lon_ref Or _
                          Actual_mouse_lat > Map_lat_ref Or _
                          Actual_mouse_lon > Set1_lon + (MyMap.Width - Set1_x) / (Pix_x_2_Lon / Map_scale) Or _
                          Actual_mouse_lat < Set1_lat - (MyMap.Height - Set1_y) / (Pix_y_2_Lat / Map_scale)) Then
-                            If Available_maps_name(ccc2) <> Map_fname Then
-                                Available_maps_list_index = ccc2
-                                Available_maps_scale_dif = Math.Abs(Available_maps_scale(ccc2) - Pix_x_2_Lon)
+                            If Available_maps_name(map_index) <> Map_fname Then
+                                Available_maps_list_index = map_index
+                                Available_maps_scale_dif = Math.Abs(Available_maps_scale(map_index) - Pix_x_2_Lon)
                                 Backup_map_availability = True
                             End If
                         End If
@@ -363,11 +363,11 @@ Partial Public Class Form1
             ElseIf World_map_coverage = 1 Then
                 ' Length of one degree of latitude and of longitude around the centre, used to
                 ' turn metres into degrees.
-                Dim comparer1 As Double = GPS_Distance(Actual_mouse_lat - 0.5, Actual_mouse_lon, Actual_mouse_lat + 0.5, Actual_mouse_lon)
-                Dim comparer2 As Double = GPS_Distance(Actual_mouse_lat, Actual_mouse_lon - 0.5, Actual_mouse_lat, Actual_mouse_lon + 0.5)
+                Dim lat_degree_length As Double = GPS_Distance(Actual_mouse_lat - 0.5, Actual_mouse_lon, Actual_mouse_lat + 0.5, Actual_mouse_lon)
+                Dim lon_degree_length As Double = GPS_Distance(Actual_mouse_lat, Actual_mouse_lon - 0.5, Actual_mouse_lat, Actual_mouse_lon + 0.5)
                 If Unit = 1 Then 'Convert from feet to meters 
-                    comparer1 /= 3.2808399
-                    comparer2 /= 3.2808399
+                    lat_degree_length /= 3.2808399
+                    lon_degree_length /= 3.2808399
                 End If
 
                 ' Rounded, and never below 1.
@@ -391,10 +391,10 @@ Partial Public Class Form1
 
                         ' The half-extent in degrees is actual_height * 830 metres divided by the
                         ' metres per degree, halved.
-                        Set1_lon = Actual_mouse_lon - actual_height * 830 / comparer2 / 2
-                        Set1_lat = Actual_mouse_lat + actual_height * 830 / comparer1 / 2
-                        Set2_lon = Actual_mouse_lon + actual_height * 830 / comparer2 / 2
-                        Set2_lat = Actual_mouse_lat - actual_height * 830 / comparer1 / 2
+                        Set1_lon = Actual_mouse_lon - actual_height * 830 / lon_degree_length / 2
+                        Set1_lat = Actual_mouse_lat + actual_height * 830 / lat_degree_length / 2
+                        Set2_lon = Actual_mouse_lon + actual_height * 830 / lon_degree_length / 2
+                        Set2_lat = Actual_mouse_lat - actual_height * 830 / lat_degree_length / 2
 
                         Map_width = 600
                         Map_height = 600

@@ -6,7 +6,7 @@ Imports GpsToolsNETcf
 ''' <summary>
 ''' The GPS jobs: reading the receiver, finding its port, capturing a position, the compass, the
 ''' track, following a route, and logging and replaying NMEA. Sentences reach the form as the
-''' parser hands them on (SerialPort_DataReceived); one test feeds a real pseudo-terminal.
+''' parser hands them on (objParser_SentenceReceived); one test feeds a real pseudo-terminal.
 ''' </summary>
 Public Class GpsTests
     Implements IDisposable
@@ -46,7 +46,7 @@ Public Class GpsTests
 
     ''' <summary>Text from the receiver, as the parser hands it to the form.</summary>
     Private Shared Sub Receive(ByVal form As Form1, ByVal text As String)
-        Invoke(form, "SerialPort_DataReceived", New NmeaSentence(text))
+        Invoke(form, "objParser_SentenceReceived", New NmeaSentence(text))
     End Sub
 
     Private Shared Sub Tick(ByVal form As Form1, ByVal timer As String)
@@ -340,7 +340,7 @@ Public Class GpsTests
                 Drive(form, Fix("120100", "4730.000", "01859.280", "019.4", "100"))
                 Assert.True(form.Average_speed > 30)
                 Assert.True(form.Direction_indicator.Visible)
-                Assert.Equal(6, form.idx)
+                Assert.Equal(6, form.Direction_indicator_index)
 
                 ' Left: 1652.73 m to B and 1111.95 m from B to C, at the mean of the current
                 ' speed and the track average.

@@ -85,7 +85,7 @@ Public Class MapTests
     Private Shared Sub Fix(ByVal form As Form1, ByVal lat As Double, ByVal lon As Double, Optional ByVal course As Double = 0)
         Dim nmea As String = String.Format(CultureInfo.InvariantCulture, "$GPRMC,120000,A,{0:00}{1:00.0000},{2},{3:000}{4:00.0000},{5},0.0,{6:0.0},010124,,*00" & vbCrLf,
             Math.Floor(Math.Abs(lat)), (Math.Abs(lat) Mod 1) * 60, If(lat < 0, "S", "N"), Math.Floor(Math.Abs(lon)), (Math.Abs(lon) Mod 1) * 60, If(lon < 0, "W", "E"), course)
-        Invoke(form, "SerialPort_DataReceived", New GpsToolsNETcf.NmeaSentence(nmea))
+        Invoke(form, "objParser_SentenceReceived", New GpsToolsNETcf.NmeaSentence(nmea))
         Assert.Empty(Answering(Sub() Invoke(form, "Timer1_Tick", Nothing, EventArgs.Empty)))
     End Sub
 
