@@ -248,7 +248,7 @@ Partial Public Class Form1
                 log_writer.WriteLine("$" & GPS_sent)
 
                 log_writer.Close()
-            Catch ex3 As Exception
+            Catch ex As Exception
 
             End Try
         End If

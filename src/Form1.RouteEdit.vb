@@ -484,7 +484,7 @@ Partial Public Class Form1
                     If TextBox9.Visible Then
                         TextBox9.Text = (Convert.ToDouble(TextBox9.Text) * 3.2808399).ToString
                     End If
-                Catch Exx As Exception
+                Catch ex As Exception
                 End Try
                 Label13.Text = "ft"
             End If

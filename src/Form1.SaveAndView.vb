@@ -329,10 +329,10 @@ Partial Public Class Form1
         Dim item As Integer
         Dim itemCol As ListView.SelectedIndexCollection = Me.ListView1.SelectedIndices
         Dim lat, lon, alt, speed As Double
-        Dim item_name, item_desc, item_desc_1, item_desc_2 As String
+        Dim item_name, item_desc, item_time, item_type As String
         Dim heading As Double = -1
         item = -1
-        item_desc_1 = ""
+        item_time = ""
         ' When several rows are selected, each overwrites the values, so the last selected row is
         ' the one shown; with no selection item stays -1 and nothing changes.
         For Each item In itemCol
@@ -344,12 +344,12 @@ Partial Public Class Form1
                     lon = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).lon
                     alt = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).alt
                     item_name = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).name
-                    item_desc_2 = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
+                    item_type = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
                     Label4.Text = Language(204) & ":"
                     Label25.Text = Language(205) & ":"
                     Label27.Text = Language(206) & ":"
-                    If item_desc_2 = "" Then
-                        item_desc_2 = "Waypoint"
+                    If item_type = "" Then
+                        item_type = "Waypoint"
                     End If
                     item_desc = M_positions(CInt(ListView1.Items(item).SubItems(0).Text)).desc
                 Case 1
@@ -357,12 +357,12 @@ Partial Public Class Form1
                     lon = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).lon
                     alt = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).alt
                     item_name = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).name
-                    item_desc_2 = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
+                    item_type = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
                     Label4.Text = Language(204) & ":"
                     Label25.Text = Language(205) & ":"
                     Label27.Text = Language(206) & ":"
-                    If item_desc_2 = "" Then
-                        item_desc_2 = "Geocache"
+                    If item_type = "" Then
+                        item_type = "Geocache"
                     End If
                     item_desc = G_positions(CInt(ListView1.Items(item).SubItems(0).Text)).desc
                 Case 2
@@ -386,18 +386,18 @@ Partial Public Class Form1
                     Label25.Text = Language(168) & ":" 'Speed
                     Label27.Text = Language(213) & ":" 'End time
                     speed = T_positions(CInt(ListView1.Items(item).SubItems(0).Text)).speed
-                    item_desc_1 = TS_to_Date(T_positions(CInt(ListView1.Items(item).SubItems(0).Text)).rec_date, True)
+                    item_time = TS_to_Date(T_positions(CInt(ListView1.Items(item).SubItems(0).Text)).rec_date, True)
                 Case 4
                     lat = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).lat
                     lon = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).lon
                     alt = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).alt
                     item_name = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).name
-                    item_desc_2 = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
+                    item_type = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).type
                     Label4.Text = Language(204) & ":"
                     Label25.Text = Language(205) & ":"
                     Label27.Text = Language(206) & ":"
-                    If item_desc_2 = "" Then
-                        item_desc_2 = "Routepoint"
+                    If item_type = "" Then
+                        item_type = "Routepoint"
                     End If
                     item_desc = R_positions(CInt(ListView1.Items(item).SubItems(0).Text)).desc
             End Select
@@ -438,11 +438,11 @@ Partial Public Class Form1
                     If heading > -1 Then
                         Label26.Text = Round(speed, 2).ToString & " km/h" 'speed
                         Label28.Text = Round(heading, 2).ToString & "°" 'heading
-                    ElseIf item_desc_1.Trim <> "" Then
+                    ElseIf item_time.Trim <> "" Then
                         Label26.Text = Round(speed, 2).ToString & " km/h" 'speed
-                        Label28.Text = item_desc_1
+                        Label28.Text = item_time
                     Else
-                        Label26.Text = item_desc_2
+                        Label26.Text = item_type
                         Label28.Text = item_desc
                     End If
                 ElseIf Unit = 1 Then
@@ -451,11 +451,11 @@ Partial Public Class Form1
                         ' Speeds are kept in km/h; e.g. 16 km/h shows as 10 mph here.
                         Label26.Text = Round(speed / 1.6, 2).ToString & " mph"
                         Label28.Text = Round(heading, 2).ToString & "°" 'heading
-                    ElseIf item_desc_1.Trim <> "" Then
+                    ElseIf item_time.Trim <> "" Then
                         Label26.Text = Round(speed / 1.6, 2).ToString & " mph"
-                        Label28.Text = item_desc_1
+                        Label28.Text = item_time
                     Else
-                        Label26.Text = item_desc_2
+                        Label26.Text = item_type
                         Label28.Text = item_desc
 
                     End If
@@ -466,11 +466,11 @@ Partial Public Class Form1
                         ' knot, with altitude still in feet.
                         Label26.Text = Round(speed / 1.852, 2).ToString & " knot" 'speed
                         Label28.Text = Round(heading, 2).ToString & "°" 'heading
-                    ElseIf item_desc_1.Trim <> "" Then
+                    ElseIf item_time.Trim <> "" Then
                         Label26.Text = Round(speed / 1.852, 2).ToString & " knot" 'speed
-                        Label28.Text = item_desc_1
+                        Label28.Text = item_time
                     Else
-                        Label26.Text = item_desc_2
+                        Label26.Text = item_type
                         Label28.Text = item_desc
                     End If
                 End If
